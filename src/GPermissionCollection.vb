@@ -1,0 +1,4 @@
+<Serializable()>
+Public Class GPermissionCollection
+    Inherits List(Of PermissionView)
+End Class

@@ -12,11 +12,11 @@ End Class
 <Serializable>
 Public Class DataCarrierIdView
     Inherits Identification
-    Private MChipType As GDeclaration.EChipType 'Integer
+    Private MChipType As GDevice.GDeclaration.EChipType 'Integer
     Private MSerialNumber As String
     Private MLuhnNumber As Integer
 
-    Public Sub New(ChipType As GDeclaration.EChipType, serialNumber As String)
+    Public Sub New(ChipType As GDevice.GDeclaration.EChipType, serialNumber As String)
         MChipType = ChipType
         MSerialNumber = serialNumber
         ' The Luhn number is computed once here from the chip type number and the serial number.
@@ -36,10 +36,10 @@ Public Class DataCarrierIdView
     End Sub
 
     Public Sub New(descriptor As RFDataCarrierDescriptor)
-        Me.New(CType(descriptor.ChipId, GDeclaration.EChipType), descriptor.SerialNumber.ToString)
+        Me.New(CType(descriptor.ChipId, GDevice.GDeclaration.EChipType), descriptor.SerialNumber.ToString)
     End Sub
 
-    Public ReadOnly Property ChipType As GDeclaration.EChipType
+    Public ReadOnly Property ChipType As GDevice.GDeclaration.EChipType
         Get
             Return MChipType
         End Get
@@ -69,7 +69,7 @@ Public Class DataCarrierIdView
     ''' On failure dciv is set to Nothing and the result is False.
     ''' </summary>
     Public Shared Function TryParse(s As String, ByRef dciv As DataCarrierIdView) As Boolean
-        Dim chipType As GDeclaration.EChipType
+        Dim chipType As GDevice.GDeclaration.EChipType
         Dim serialNumber As String = ""
 
         Dim res As Boolean = GGDevice.ExtractChipIdAndSerialNumber(s, chipType, serialNumber)

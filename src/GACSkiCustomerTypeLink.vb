@@ -16,6 +16,15 @@ Public Class GACSkiCustomerTypeLink
     Public GMoreInfo_CompanyCode As GBasic.GBString
     Public GMoreInfo_Value As GBasic.GBString
     Public Sub New()
+        Init()
+    End Sub
+
+    ''' <summary>
+    ''' Puts the link back to its defaults: no keys and every code empty.
+    ''' </summary>
+    Friend Sub Init()
+        InternalRef = 0
+        ACSkiCustomerType_SDInternalRef = 0
         Me.GContractCustomer_Code = New GBString
         Me.GContractCustomer_CompanyCode = New GBString
         Me.GPriceGroup_Code = New GBString

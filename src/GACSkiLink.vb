@@ -19,6 +19,18 @@ Public Class GACSkiValidityLink
     Public GProductType_Code As New GBString
     Public GProductType_CompanyCode As New GBString
     ''' <summary>
+    ''' Puts the link back to its defaults: no keys, usage 0 and every code empty.
+    ''' </summary>
+    Friend Sub Init()
+        InternalRef = 0
+        ACSkiValidity_SDInternalRef = 0
+        GUnit_Code = New GBString
+        GUnit_CompanyCode = New GBString
+        GUsage = 0
+        GProductType_Code = New GBString
+        GProductType_CompanyCode = New GBString
+    End Sub
+    ''' <summary>
     ''' Validation runs first, so no data call is made when a mandatory field is missing.
     ''' </summary>
     Public Function AddNew(ByRef GCommit As Boolean) As Boolean

@@ -173,7 +173,7 @@ Public MustInherit Class GAccessControl
     Public MustOverride Function GetRideForInvoicing(CompanyCode As String, StartDate As Date, EndDate As Date, Mode As IRide.RideForInvoicingModeEnum, RideFilters As GCollectionGRideFilter) As GCollectionGRideView Implements IRide.GetRideForInvoicing
 
     Public MustOverride Function GetRideHistory(CompanyCode As String, StartDate As Date, EndDate As Date, RideFilter As GRideFilter, IncludeErroneous As Boolean) As GCollectionGRideView Implements IRide.GetRideHistory
-    Public MustOverride Function GetCounters(CompanyCode As String, flags As CounterTypeEnum) As CounterView() Implements IRide.GetCounters
+    Public MustOverride Function GetCounters(CompanyCode As String, flags As CounterTypeEnum) As Global.GAccessControl.Wrapz.Views.CounterView() Implements IRide.GetCounters
     Public MustOverride Function GetKeycardPermissions(companyCode As String, datacarrier As RFDataCarrier) As PermissionResponseView Implements IPermission.GetKeycardPermissions
     Public MustOverride Function GetBarCodePermissions(companyCode As String, BarCodeData As String, ByRef SerialNumber As DataCarrierIdView) As PermissionResponseView Implements IPermission.GetBarCodePermissions
     Public MustOverride Function BlockDataCarrier(companyCode As String, SerialNumber As DataCarrierIdView, StartDate As DateTime, EndDate As DateTime, message As String) As ValidationView Implements IPermission.BlockDataCarrier

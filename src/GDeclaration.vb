@@ -146,6 +146,30 @@ Public Module GDeclaration
 #End Region
 
    ''' <summary>
+   ''' The five areas of a multi-credit validity (SDDays1 to SDDays5).
+   ''' </summary>
+   Public Enum EConstACSkiMultiCreditDaysArea
+      EConstACSkiMultiCreditDaysArea1 = 1
+      EConstACSkiMultiCreditDaysArea2 = 2
+      EConstACSkiMultiCreditDaysArea3 = 3
+      EConstACSkiMultiCreditDaysArea4 = 4
+      EConstACSkiMultiCreditDaysArea5 = 5
+   End Enum
+
+   ''' <summary>
+   ''' The seven sections of a section credit (SDSection1 to SDSection7).
+   ''' </summary>
+   Public Enum EConstSectionNumber
+      EConstSectionNumber1 = 1
+      EConstSectionNumber2 = 2
+      EConstSectionNumber3 = 3
+      EConstSectionNumber4 = 4
+      EConstSectionNumber5 = 5
+      EConstSectionNumber6 = 6
+      EConstSectionNumber7 = 7
+   End Enum
+
+   ''' <summary>
    ''' Values are implicit, 0 to 3 in declaration order, so inserting or reordering members
    ''' changes the stored numbers.
    ''' </summary>

@@ -507,7 +507,7 @@ Public Class GGSDControl
 
 		' These settings are read whether or not the earlier steps succeeded, and their defaults
 		' apply when the keys are absent.
-		GConfig.ReadLong("Handshake", "RetryDelay", 30, GHS2TaskRequest._RetryDelayFailedInSeconds)
+		GConfig.ReadLong("Handshake", "RetryDelay", 30, GHandShake.GHS2TaskRequest._RetryDelayFailedInSeconds)
 
 		GConfig.ReadString("SD370", "Login", "sa", GCConfig.SD370_Login)
 		GConfig.ReadBoolean("SD370", "OpenBitmapsV3", False, GCConfig.OpenBitmapsV3)

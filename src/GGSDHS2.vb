@@ -31,7 +31,7 @@ Public Class GGSDHS2
 
     Private AnswerHSHData As GHSHData
     Private CurrentInquiryPermissions As GInquiry
-    Private CurrentTicket As GTicket
+    Private CurrentTicket As GHandShake.GTicket
     Private CurrentInquiryTicketUsage As GInquiry
     Private CurrentInquiryTransactions As GInquiry
     Private _trace As GTrace

@@ -11,7 +11,7 @@ Partial Class GMACSki
         ' Every call takes a new key from GB.InternalRef, so adding the same object twice inserts
         ' two rows. The key is used only in the statement. The InternalRef of the passed object is
         ' not set from it.
-        InternalRef = GB.InternalRef()
+        InternalRef = GBasicGBGlobal_definst.GB.InternalRef()
         LSQL = " INSERT INTO ACSkiCustomerTypeLink (InternalRef,ACSkiCustomerType_SDInternalRef,"
         LSQL = LSQL & "GContractCustomer_Code,GContractCustomer_CompanyCode,GPriceGroup_Code,GPriceGroup_CompanyCode,"
         LSQL = LSQL & "GProductType_Code,GProductType_CompanyCode,GCustomerType_Code,GCustomerType_CompanyCode,"
@@ -134,7 +134,7 @@ Partial Class GMACSki
 
         ' A failed query and a missing row both record the same not-found code. The caller cannot
         ' tell them apart from the return value.
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, EErrorCode.GERR_ACSKI_ERR_LINKTYPE_NOTFOUND, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "FindCustomerTypeLink", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EFindCustomerTypeLink, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "FindCustomerTypeLink", "", "", 0, "")
 
         ' The result set is closed on both paths whenever the query produced one. This happens
         ' after any error is recorded.
@@ -188,7 +188,7 @@ Partial Class GMACSki
         Dim succeed As Boolean = True
         ' Same key rule as AddNewCustomerTypeLink. Each call draws a new key, and the passed
         ' object's InternalRef is left as it was.
-        InternalRef = GB.InternalRef()
+        InternalRef = GBasicGBGlobal_definst.GB.InternalRef()
         LSQL = " INSERT INTO ACSkiValidityLink (InternalRef,ACSkiValidity_SDInternalRef,"
         LSQL = LSQL & "GUnit_Code,GUnit_CompanyCode, GUsage,GProductType_Code,GProductType_CompanyCode)"
         LSQL = LSQL & " VALUES (" & InternalRef
@@ -297,7 +297,7 @@ Partial Class GMACSki
 
 
         ' A failed query and a missing row both record the validity-link not-found code.
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, EErrorCode.GERR_ACSKI_ERR_VALIDITYLINK_NOTFOUND, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "FindValidityLink", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EFindValidityLink, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "FindValidityLink", "", "", 0, "")
 
         If Not LResult Is Nothing Then LResult.Close()
 
@@ -361,7 +361,7 @@ Partial Class GMACSki
 
         ' The credit methods record an error on failure, including a failure to open the
         ' transaction. The link methods only return False.
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, EErrorCode.GERR_ACSKI_ERR_ADD_TIMECREDIT_FAIL, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "AddNewTimeCredit", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EAddNewTimeCredit, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "AddNewTimeCredit", "", "", 0, "")
 
         AddNewTimeCredit = succeed
     End Function
@@ -396,7 +396,7 @@ Partial Class GMACSki
 
         If GCommit Then Call EndTransactionGGSDC(succeed)
 
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, EErrorCode.GERR_ACSKI_ERR_UPDATE_TIMECREDIT_FAIL, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "UpdateTimeCredit", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EUpdateTimeCredit, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "UpdateTimeCredit", "", "", 0, "")
         UpdateTimeCredit = succeed
     End Function
 
@@ -438,7 +438,7 @@ Partial Class GMACSki
 
         ' The error is recorded before the result set is closed. The return value still carries
         ' the outcome to the caller.
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, EErrorCode.GERR_ACSKI_ERR_FIND_TIMECREDIT_FAIL, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "FindTimeCredit", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EFindTimeCredit, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "FindTimeCredit", "", "", 0, "")
 
         If Not LResult Is Nothing Then LResult.Close()
 
@@ -481,7 +481,7 @@ Partial Class GMACSki
 
         If GCommit Then Call EndTransactionGGSDC(succeed)
 
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, EErrorCode.GERR_ACSKI_ERR_ADD_NOCONSTIMECREDIT_FAIL, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "AddNewNoConsTimeCredit", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EAddNewNoConsTimeCredit, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "AddNewNoConsTimeCredit", "", "", 0, "")
 
         AddNewNoConsTimeCredit = succeed
     End Function
@@ -517,7 +517,7 @@ Partial Class GMACSki
 
         If GCommit Then Call EndTransactionGGSDC(succeed)
 
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, EErrorCode.GERR_ACSKI_ERR_UPDATE_NOCONSTIMECREDIT_FAIL, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "UpdateNoConsTimeCredit", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EUpdateNoConsTimeCredit, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "UpdateNoConsTimeCredit", "", "", 0, "")
         UpdateNoConsTimeCredit = succeed
     End Function
 
@@ -561,7 +561,7 @@ Partial Class GMACSki
         End If
 
         ' A failed query and an empty result both record the same find-fail code.
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, EErrorCode.GERR_ACSKI_ERR_FIND_NOCONSTIMECREDIT_FAIL, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "FindNoConsTimeCredit", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EFindNoConsTimeCredit, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "FindNoConsTimeCredit", "", "", 0, "")
 
         If Not LResult Is Nothing Then LResult.Close()
 
@@ -599,7 +599,7 @@ Partial Class GMACSki
 
         If GCommit Then Call EndTransactionGGSDC(succeed)
 
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, EErrorCode.GERR_ACSKI_ERR_ADD_POINTCREDIT_FAIL, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "AddNewPointCredit", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EAddNewPointCredit, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "AddNewPointCredit", "", "", 0, "")
 
         AddNewPointCredit = succeed
     End Function
@@ -634,7 +634,7 @@ Partial Class GMACSki
         If GCommit Then Call EndTransactionGGSDC(succeed)
 
         ' The error is recorded after the transaction has ended, whichever step failed.
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, EErrorCode.GERR_ACSKI_ERR_UPDATE_POINTCREDIT_FAIL, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "UpdatePointCredit", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EUpdatePointCredit, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "UpdatePointCredit", "", "", 0, "")
         UpdatePointCredit = succeed
     End Function
 

@@ -626,7 +626,7 @@ Partial Friend Class GMACSki
       ACSkiValidity.SDLawControl = TmpResult.rdoColumns("SDLawControl").Value
       ' Any stored value other than 0 reads back as DepYes; for example, 2 becomes DepYes. Only 0
       ' gives DepNo.
-      ACSkiValidity.SDDeposit = IIf(TmpResult.rdoColumns("SDDeposit").Value = 0, GACSki.GDeclaration.ESDDeposit.DepNo, GACSki.GDeclaration.ESDDeposit.DepYes)
+      ACSkiValidity.SDDeposit = IIf(TmpResult.rdoColumns("SDDeposit").Value = 0, ESDDeposit.ESDDNoPermit, ESDDeposit.ESDDPermit)
       ACSkiValidity.SDHourPeriod = TmpResult.rdoColumns("SDHourPeriod").Value
     Else
       Result = False

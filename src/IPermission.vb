@@ -10,7 +10,7 @@ Public Interface IPermission
    Function GetBarCodePermissions(ByVal CompanyCode As String, ByVal BarCodeData As String, ByRef SerialNumber As DataCarrierIdView) As PermissionResponseView
    Function GetPermissions(ByVal CompanyCode As String, ByVal DatacarrierId As String) As PermissionResponseView
    Function BlockDataCarrier(ByVal CompanyCode As String, ByVal SerialNumber As DataCarrierIdView, ByVal StartDate As Date, ByVal EndDate As Date, ByVal message As String) As ValidationView
-   Function BlockPermissions(ByVal CompanyCode As String, ByVal Permissions As gd.GPermissionCollection, ByVal StartDate As Date, ByVal EndDate As Date, ByVal message As String) As ValidationView
+   Function BlockPermissions(ByVal CompanyCode As String, ByVal Permissions As GPermissionCollection, ByVal StartDate As Date, ByVal EndDate As Date, ByVal message As String) As ValidationView
    Function IsDataCarrierBlocked(ByVal CompanyCode As String, ByVal DatacarrierId As DataCarrierIdView) As DataCarrierStatusEnum
    Function GetBlockingMessage(ByVal CompanyCode As String, ByVal DatacarrierId As DataCarrierIdView) As String
    Function UnblockDataCarrier(ByVal CompanyCode As String, ByVal DatacarrierId As DataCarrierIdView) As ValidationView

@@ -115,8 +115,11 @@ Namespace GBasic
             End Try
         End Function
 
+        ''' <summary>
+        ''' Reports a failed start to the trace; the error that caused it stays in Error.
+        ''' </summary>
         Public Sub ErrorInitMessage(ByVal Text As String, ByVal ClassName As String, ByVal MethodName As String)
-            MyError.InitWithString(Text, GDeclaration.EErrorLevel.ElFatal, ClassName, MethodName)
+            Diagnostics.Trace.WriteLine(ClassName & "." & MethodName & ": " & Text & " (" & MyError.Message.Message & ")")
         End Sub
 
         ''' <summary>

@@ -847,7 +847,7 @@ Public Class GGSDControl
 		If FindTicket(SDInternalRef, ACSkiTicket) = False Then
 			Return False
 		Else
-			Dim FindG7LinkAnswer = FindG7Link(ACSkiTicket.ACSkiValidity_SDInternalRef, ACSkiTicket.ACSkiCustomerType_SDInternalRef)
+			Dim FindG7LinkAnswer = FindG7Link(ACSkiTicket.ACSkiCustomerType_SDInternalRef, ACSkiTicket.ACSkiValidity_SDInternalRef)
 			If Not FindG7LinkAnswer.Success Then
 				Return False
 			Else

@@ -8,10 +8,9 @@ Partial Class GMACSki
 		Dim LSQL As String
 		Dim InternalRef As Double
         Dim succeed As Boolean = True
-        ' Every call takes a new key from GB.InternalRef, so adding the same object twice inserts
-        ' two rows. The key is used only in the statement. The InternalRef of the passed object is
-        ' not set from it.
-        InternalRef = GBasicGBGlobal_definst.GB.InternalRef()
+        ' The key is the one ValidateAddNew drew from GB.InternalRef, so the object finds, updates
+        ' and deletes the row it added.
+        InternalRef = ACSkiCustomerTypeLink.InternalRef
         LSQL = " INSERT INTO ACSkiCustomerTypeLink (InternalRef,ACSkiCustomerType_SDInternalRef,"
         LSQL = LSQL & "GContractCustomer_Code,GContractCustomer_CompanyCode,GPriceGroup_Code,GPriceGroup_CompanyCode,"
         LSQL = LSQL & "GProductType_Code,GProductType_CompanyCode,GCustomerType_Code,GCustomerType_CompanyCode,"
@@ -186,9 +185,8 @@ Partial Class GMACSki
         Dim LSQL As String
         Dim InternalRef As Double
         Dim succeed As Boolean = True
-        ' Same key rule as AddNewCustomerTypeLink. Each call draws a new key, and the passed
-        ' object's InternalRef is left as it was.
-        InternalRef = GBasicGBGlobal_definst.GB.InternalRef()
+        ' Same key rule as AddNewCustomerTypeLink: the key ValidateAddNew gave the object.
+        InternalRef = ACSkiValidityLink.InternalRef
         LSQL = " INSERT INTO ACSkiValidityLink (InternalRef,ACSkiValidity_SDInternalRef,"
         LSQL = LSQL & "GUnit_Code,GUnit_CompanyCode, GUsage,GProductType_Code,GProductType_CompanyCode)"
         LSQL = LSQL & " VALUES (" & InternalRef

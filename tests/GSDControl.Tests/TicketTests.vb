@@ -158,4 +158,18 @@ Public Class TicketTests
         Assert.Equal(New Byte() {5, 6, 9}, GSupportedChipType.Proxy.GetAllForAllCompanies().OrderBy(Function(b) b).ToArray())
     End Sub
 
+    <Fact>
+    Public Sub ChipTypesOfTheDomainsACompanySells()
+        Data.CustomerType(101, 1, "AD", 12, "Adult")
+        Data.CustomerTypeLink(101, "ADULT")
+        Site.Local("INSERT INTO ACSkiSupportedChipType VALUES (5, 'Mifare', 1)", "INSERT INTO ACSkiSupportedChipType VALUES (6, 'Legic', 2)")
+        Dim chips As New GCollectionGChipTypes
+        Assert.True(SD.GGSDC.FindChipTypeByCompany("SKI", chips))
+        Assert.Equal("Mifare", chips.Single().ChipTypeLabel)
+        Assert.Equal(5, chips(1).ChipTypeCode)
+        Site.G7("INSERT INTO Company VALUES ('BIKE', NULL)")
+        Assert.False(SD.GGSDC.FindChipTypeByCompany("BIKE", chips))
+        Assert.Equal("No chip type found for the company", LastError)
+    End Sub
+
 End Class

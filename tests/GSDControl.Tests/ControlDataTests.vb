@@ -5,10 +5,9 @@ Imports Xunit
 ''' the cash desk's ticket code and request.
 ''' </summary>
 Public Class ControlDataTests
-    Private ReadOnly Site As New Site(Data.G7Ticket("SKI", 1, "ADULT", "DAY", "SKIPASS"))
-    Private ReadOnly SD As GSDGlobal = Site.Started()
-
+    Inherits SiteTests
     Public Sub New()
+        MyBase.New({Data.G7Ticket("SKI", 1, "ADULT", "DAY", "SKIPASS")})
         SD.GGSDC.bSDControl = True
         Data.Validity(201, 1, "1D", 30, "One day")
         Data.ValidityLink(201, "DAY", 1)

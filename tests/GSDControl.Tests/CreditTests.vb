@@ -4,14 +4,10 @@ Imports Xunit
 ''' The credit of each law control, kept per validity: stored, read back, updated and checked.
 ''' </summary>
 Public Class CreditTests
-    Private ReadOnly Site As New Site()
-    Private ReadOnly SD As GSDGlobal = Site.Started()
-
-    Private ReadOnly Property LastError As String
-        Get
-            Return SD.GGSDC.Error.Message.Message
-        End Get
-    End Property
+    Inherits SiteTests
+    Public Sub New()
+        MyBase.New({})
+    End Sub
 
     <Fact>
     Public Sub TimeCredit()

@@ -5,8 +5,10 @@ Imports Xunit
 ''' decoding of a keycard's left and right codes and the reload rules.
 ''' </summary>
 Public Class LinkTests
-    Private ReadOnly Site As New Site(Data.G7Ticket("SKI", 1, "ADULT", "DAY", "SKIPASS"))
-    Private ReadOnly SD As GSDGlobal = Site.Started()
+    Inherits SiteTests
+    Public Sub New()
+        MyBase.New({Data.G7Ticket("SKI", 1, "ADULT", "DAY", "SKIPASS")})
+    End Sub
 
     ''' <summary>Customer type 101 (right 12) and validity 201 (left 30) of domain 1, sold as ticket 301 and linked to G7 ticket SKI1.</summary>
     Private Sub LinkedTicket(Optional codeType As GDeclaration.EGCodeType = GDeclaration.EGCodeType.EGCTNone)
@@ -34,7 +36,7 @@ Public Class LinkTests
         Assert.False(SD.GGSDC.FindNextCustomerTypeLink(walk))
         Assert.True(ctLink.Delete(True))
         Assert.False(ctFound.Find(ctLink.InternalRef))
-        Assert.Equal("Customer type link not found", SD.GGSDC.Error.Message.Message)
+        Assert.Equal("Customer type link not found", LastError)
 
         Dim vLink As GACSkiValidityLink = Data.ValidityLink(201, "DAY", 1)
         vLink.GUsage = 2
@@ -49,9 +51,9 @@ Public Class LinkTests
         Assert.False(vFound.Find(vLink.InternalRef))
 
         Assert.False(New GACSkiCustomerTypeLink().AddNew(True))
-        Assert.Equal("The customer type of the link is mandatory", SD.GGSDC.Error.Message.Message)
+        Assert.Equal("The customer type of the link is mandatory", LastError)
         Assert.False(New GACSkiValidityLink().AddNew(True))
-        Assert.Equal("The validity of the link is mandatory", SD.GGSDC.Error.Message.Message)
+        Assert.Equal("The validity of the link is mandatory", LastError)
     End Sub
 
     <Fact>

@@ -5,14 +5,10 @@ Imports Xunit
 ''' tickets and their code parameters, sections, period groups, barcode layouts and chip types.
 ''' </summary>
 Public Class MasterDataTests
-    Private ReadOnly Site As New Site()
-    Private ReadOnly SD As GSDGlobal = Site.Started()
-
-    Private ReadOnly Property LastError As String
-        Get
-            Return SD.GGSDC.Error.Message.Message
-        End Get
-    End Property
+    Inherits SiteTests
+    Public Sub New()
+        MyBase.New({})
+    End Sub
 
     <Fact>
     Public Sub CompanyRoundTrip()

@@ -7,12 +7,10 @@ Imports Xunit
 ''' the web ride history request and the permission serial number.
 ''' </summary>
 Public Class PrintingTests
-    Private ReadOnly Site As New Site("INSERT INTO Printer VALUES ('P1', 3)", "INSERT INTO CompanyOption VALUES ('SKI', 'SCDOcc')")
-    Private ReadOnly SD As GSDGlobal
-
+    Inherits SiteTests
     Public Sub New()
-        Site.Local("INSERT INTO ACSkiCompany (SDCompanyCode, GCompanyCode, WebServerName) VALUES (10, 'SKI', 'web.example')")
-        SD = Site.Started()
+        MyBase.New({"INSERT INTO Printer VALUES ('P1', 3)", "INSERT INTO CompanyOption VALUES ('SKI', 'SCDOcc')"},
+                   "INSERT INTO ACSkiCompany (SDCompanyCode, GCompanyCode, WebServerName) VALUES (10, 'SKI', 'web.example')")
     End Sub
 
     Private Shared Sub Layout(printerType As Integer, paperSource As Integer, x As Short)

@@ -88,3 +88,24 @@ Friend Class Site
         End Using
     End Sub
 End Class
+
+''' <summary>
+''' Tests that each run on a started site of their own.
+''' </summary>
+Public MustInherit Class SiteTests
+    Friend ReadOnly Site As Site
+    Friend ReadOnly SD As GSDGlobal
+
+    ''' <summary>A site with these G7 statements, and statements on the working database made before the start.</summary>
+    Friend Sub New(g7Statements() As String, ParamArray localStatements() As String)
+        Site = New Site(g7Statements)
+        Site.Local(localStatements)
+        SD = Site.Started()
+    End Sub
+
+    Protected ReadOnly Property LastError As String
+        Get
+            Return SD.GGSDC.Error.Message.Message
+        End Get
+    End Property
+End Class

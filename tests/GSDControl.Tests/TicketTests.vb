@@ -6,14 +6,10 @@ Imports Xunit
 ''' supported per company.
 ''' </summary>
 Public Class TicketTests
-    Private ReadOnly Site As New Site()
-    Private ReadOnly SD As GSDGlobal = Site.Started()
-
-    Private ReadOnly Property LastError As String
-        Get
-            Return SD.GGSDC.Error.Message.Message
-        End Get
-    End Property
+    Inherits SiteTests
+    Public Sub New()
+        MyBase.New({})
+    End Sub
 
     <Fact>
     Public Sub StandardTicketKeepsItsCodeRow()

@@ -82,9 +82,6 @@ Namespace GBasic
             Return (CompanyCode & "|" & Code & "|" & Usage).GetHashCode()
         End Function
 
-        Public Overrides Function ToString() As String
-            Return Code & Usage
-        End Function
     End Class
 
     <Serializable>

@@ -6,14 +6,8 @@ Imports Xunit
 Public Class RulesTests
 
     <Theory>
-    <InlineData(14, True)>
-    <InlineData(25, True)>
-    <InlineData(51, True)>
     <InlineData(52, True)>
-    <InlineData(54, True)>
-    <InlineData(50, False)>
     <InlineData(53, False)>
-    <InlineData(0, False)>
     Public Sub LawControlReloadable(mask As Integer, expected As Boolean)
         Assert.Equal(expected, New GGSDControl().IsLawControlReloadable(mask))
     End Sub

@@ -76,9 +76,7 @@ Public Class GTechnoTourData
                         Validity = RSTechnoTourData.rdoColumns("TechnoValidity").Value
                         If (TechnoN >= 0) Then
                             sSQL = "SELECT * FROM TechnoPosition WHERE BCType='NL300'"
-                            Found = MDB.ExecuteQueryWithResult(sSQL, RSTechnoTourData, NbrAffected)
-                            Found = Found And (NbrAffected = 1)
-                            If Found Then
+                            If MDB.ExecuteQueryWithResult(sSQL, RSTechnoTourData, NbrAffected) And (NbrAffected = 1) Then
                                 BCNL300.XPos = RSTechnoTourData.rdoColumns("XPos").Value
                                 BCNL300.YPos = RSTechnoTourData.rdoColumns("YPos").Value
                                 BCNL300.XDim = RSTechnoTourData.rdoColumns("XDim").Value
@@ -122,9 +120,7 @@ Public Class GTechnoTourData
                         End If
                         If (TechnoHHH > 0) Then
                             sSQL = "SELECT * FROM TechnoPosition WHERE BCType='NL500'"
-                            Found = MDB.ExecuteQueryWithResult(sSQL, RSTechnoTourData, NbrAffected)
-                            Found = Found And (NbrAffected = 1)
-                            If Found Then
+                            If MDB.ExecuteQueryWithResult(sSQL, RSTechnoTourData, NbrAffected) And (NbrAffected = 1) Then
                                 BCNL500.XPos = RSTechnoTourData.rdoColumns("XPos").Value
                                 BCNL500.YPos = RSTechnoTourData.rdoColumns("YPos").Value
                                 BCNL500.XDim = RSTechnoTourData.rdoColumns("XDim").Value

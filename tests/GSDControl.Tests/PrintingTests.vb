@@ -51,7 +51,7 @@ Public Class PrintingTests
         Dim nl300 As New GRField, nl500 As New GRField
         ' Without a TechnoPosition row each barcode takes its default place.
         Dim technoTour As New GTechnoTourData
-        technoTour.FindData(request, nl300, nl500)
+        Assert.True(technoTour.FindData(request, nl300, nl500))
         Assert.Equal("15342456@0760107", nl300.Info)
         Assert.Equal(8, nl300.Format)
         Assert.Equal(95S, nl300.XPos)

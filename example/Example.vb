@@ -31,7 +31,7 @@ Module Example
             Console.WriteLine("Init failed: " & sd.GGSDC.Error.Message.Message)
             Return 1
         End If
-        Console.WriteLine("Init: OK, web server " & sd.GGSDC.WebServerName)
+        Console.WriteLine("Init: OK, driver " & GSDControl.GAccessControl.CurrentAccessControlType.ToString() & ", web server " & sd.GGSDC.WebServerName)
 
         ' An adult (right code 12) one-day (left code 30) pass of domain 1, sold as the cash desk's ticket SKI1.
         Dim adult As New GACSkiCustomerType With {.SDInternalRef = 101, .SDDomainCode = 1, .SDRightCode = 12}
@@ -59,8 +59,7 @@ Module Example
             Console.WriteLine("Keycard codes 10/30/12: not decoded")
         End If
 
-        ' Ski370 control is on for this site (the company option SCDCompany, whose driver this example does not load).
-        sd.GGSDC.bSDControl = True
+        ' Ski370 control is on for this site: its company allows SCDCompany.
         Dim answer As GFindControlDataSki370Answer = Nothing
         If sd.GGSDC.FindControlDataFromG7(New GBasic.GBString("SKI"), New GBasic.GBString("SKI1"), Nothing, Nothing, Nothing, Nothing, answer) Then
             Console.WriteLine("Control data of SKI1: customer type " & answer.ACSkiCustomerType.SDRightCode & " (" & answer.ACSkiCustomerType.SDLabel.Value &

@@ -1,5 +1,6 @@
--- The example site: company SKI (season 2025/26, ticket SKI1 = adult day pass) and its domain 1.
+-- The example site: company SKI (Ski370 access control, season 2025/26, ticket SKI1 = adult day pass) and its domain 1.
 INSERT INTO Company VALUES ('SKI', NULL);
+INSERT INTO CompanyOption VALUES ('SKI', 'SCDCompany');
 INSERT INTO Season VALUES ('2025-12-01', '2026-04-30');
 INSERT INTO Ticket VALUES ('SKI', 'SKI', 1, 'ADULT', 'SKI', 'DAY', 'SKI', 'SKIPASS', 'SKI');
 INSERT INTO local.ACSkiDomain VALUES (1, 10, 'Alpha', NULL, NULL);

@@ -7,8 +7,7 @@ Imports Xunit
 Public Class ControlDataTests
     Inherits SiteTests
     Public Sub New()
-        MyBase.New({Data.G7Ticket("SKI", 1, "ADULT", "DAY", "SKIPASS")})
-        SD.GGSDC.bSDControl = True
+        MyBase.New({Data.G7Ticket("SKI", 1, "ADULT", "DAY", "SKIPASS"), Data.CompanyOption("SCDCompany")})
         Data.Validity(201, 1, "1D", 30, "One day")
         Data.ValidityLink(201, "DAY", 1)
     End Sub
@@ -100,7 +99,10 @@ Public Class ControlDataTests
         Assert.False(SD.GGSDC.TestErrorFindControlData("SKI", "SKI2"))
         Linked(101)
         Assert.Equal(101, Found())
-        SD.GGSDC.bSDControl = False
+        ' Without the option SCDCompany, a new start turns control off.
+        Site.G7("DELETE FROM CompanyOption")
+        GGlobal.InitOk = False
+        Assert.True(SD.GGSDC.Init())
         Assert.Equal(0, Found())
         Assert.False(SD.GGSDC.TestErrorFindControlData("SKI", "SKI1"))
     End Sub

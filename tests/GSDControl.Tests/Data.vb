@@ -59,6 +59,11 @@ Friend Module Data
         Return link
     End Function
 
+    ''' <summary>The company option (SCDCompany, SHS2Config, SDTAControl...) allowed to company SKI.</summary>
+    Public Function CompanyOption(code As String) As String
+        Return String.Format("INSERT INTO CompanyOption VALUES ('SKI', '{0}')", code)
+    End Function
+
     ''' <summary>The G7 ticket Code+Usage sold as this customer type, unit and product type.</summary>
     Public Function G7Ticket(code As String, usage As Short, customerType As String, unit As String, productType As String) As String
         Return String.Format("INSERT INTO Ticket VALUES ('SKI', '{0}', {1}, '{2}', 'SKI', '{3}', 'SKI', '{4}', 'SKI')", code, usage, customerType, unit, productType)

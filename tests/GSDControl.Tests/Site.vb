@@ -41,6 +41,8 @@ Friend Class Site
         GGlobal.GSD370I = Nothing
         GGlobal.GSDHS2I = Nothing
         GGlobal.InitOk = False
+        ' So is the loaded driver: a site starts with none, and its Init loads its own.
+        GetType(GAccessControl).GetField("m_CurrentAccessControl", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
     End Sub
 
     ''' <summary>Starts the library on the site; the result of Init.</summary>

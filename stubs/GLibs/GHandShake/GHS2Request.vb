@@ -8,6 +8,8 @@ Namespace GHandShake
     Public Class GPermission
         Public UPId As String = ""
         Public G7TicketCode As String = ""
+        Public EndValidity As New GBDate
+        Public Blocked As Boolean  ' a block of this permission alone
         Public PermissionUsed As Boolean
         Public bKnownTicketUsage As Boolean
         Public LastDate As New GBDate

@@ -2,6 +2,7 @@ Imports GDevice
 Imports GBasic
 Imports GKDLibCS
 
+<Serializable>
 Public MustInherit Class Identification
 End Class
 

@@ -31,3 +31,11 @@ CREATE TABLE Printer (
 CREATE TABLE DefaultChipType (
     ChipType INTEGER NOT NULL
 );
+-- A company's handshake (HS2) settings: TransmitType 1 = TCP socket to ServerName:ServerPort, 2 = the folder Directory.
+CREATE TABLE HS2Config (
+    CompanyCode TEXT PRIMARY KEY,
+    TransmitType INTEGER NOT NULL,
+    ServerName TEXT,
+    ServerPort INTEGER,
+    Directory TEXT
+);

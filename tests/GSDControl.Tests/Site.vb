@@ -37,6 +37,7 @@ Friend Class Site
               "INSERT INTO ACSkiDomain VALUES (3, 0, 'Pool', NULL, NULL)", "INSERT INTO ACSkiDomainLinks VALUES (1, 2)")
         GACSkiPool.ResetAllSkiPool()
         GSupportedChipType.Proxy.ResetProxy()
+        GGSDHS2.ResetHandshakeConfig()
         GGlobal.GSDControlI = Nothing
         GGlobal.GSD370I = Nothing
         GGlobal.GSDHS2I = Nothing

@@ -111,7 +111,18 @@ Namespace GHandShake
         ''' Whether a server answers on this address and port (a TCP connect).
         ''' </summary>
         Public Shared Function IsAlive(ByVal ServerName As String, ByVal Port As Integer) As GResponseView
-            Throw New NotImplementedException()
+            Dim response As New GResponseView
+            Dim watch As Stopwatch = Stopwatch.StartNew()
+            Try
+                Using client As New Net.Sockets.TcpClient()
+                    client.Connect(ServerName, Port)
+                End Using
+                response.Status = GResponseView.StatusEnum.SendRecv_ok
+            Catch ex As Net.Sockets.SocketException
+                response.GBError = GHS2Request.NewError("Handshake server not reachable", ServerName & ":" & Port, ex.Message)
+            End Try
+            response.ElapsedMilliSeconds = watch.ElapsedMilliseconds
+            Return response
         End Function
     End Class
 

@@ -1,5 +1,10 @@
 ' Stand-in for the maker's GHandShake assembly: a request to the handshake HS2 server (blacklist and
-' whitelist records, inquiries) and its answer.
+' whitelist records, inquiries), sent as XML over TCP (stubs/HS2Server), and its answer.
+Imports System.Globalization
+Imports System.IO
+Imports System.Net.Sockets
+Imports System.Text
+Imports System.Xml
 Imports GBasic
 
 Namespace GHandShake
@@ -14,9 +19,29 @@ Namespace GHandShake
         Public ReadOnly Days As New GCredit
         Public ReadOnly Time As New GCredit
         Public ReadOnly Points As New GCredit
+        ''' <summary>Whether the permission is blocked (a permissions inquiry tells).</summary>
+        Public Blocked As Boolean
 
         Public Function GetG7TicketCode() As String
             Return G7TicketCode
+        End Function
+
+        ''' <summary>A permission of an answer; a credit inquiry fills the counter of its type.</summary>
+        Friend Shared Function FromXml(ByVal Element As XElement, ByVal Type As GGlobal.EACHS2InquiryType) As GPermission
+            Dim permission As New GPermission With {.UPId = Element.<UPID>.Value, .G7TicketCode = If(Element.<Ticket>.Value, ""),
+                .PermissionUsed = Element.<Used>.Value = "true", .Blocked = Element.<Blocked>.Value = "true"}
+            If Element.<LastDate>.Value <> "" Then permission.LastDate.Value = Date.Parse(Element.<LastDate>.Value, CultureInfo.InvariantCulture)
+            Dim credit As GCredit = Nothing
+            Select Case Type
+                Case GGlobal.EACHS2InquiryType.Duration : credit = permission.Days
+                Case GGlobal.EACHS2InquiryType.Time : credit = permission.Time
+                Case GGlobal.EACHS2InquiryType.Point : credit = permission.Points
+            End Select
+            If credit IsNot Nothing Then
+                credit.Purchased = CInt(Element.<CreditPurchased>.Value)
+                credit.Used = CInt(Element.<CreditUsed>.Value)
+            End If
+            Return permission
         End Function
     End Class
 
@@ -58,6 +83,18 @@ Namespace GHandShake
         Public Sub AddPermission(ByVal Permission As GPermission)
             Permissions.Add(Permission)
         End Sub
+
+        Friend Function ToXml() As XElement
+            Return <Whitelist><Action><%= Action.ToString() %></Action><Expire><%= WireDate(Expire) %></Expire>
+                       <Coding><%= CInt(MyCoding) %></Coding><UTID><%= MyUTID %></UTID>
+                       <%= From p In Permissions Select <UPID><%= p.UPId %></UPID> %></Whitelist>
+        End Function
+
+        ''' <summary>A date on the wire: ISO 8601, empty when null.</summary>
+        Friend Shared Function WireDate(ByVal Value As GBDate) As String
+            If Value Is Nothing OrElse Value.IsNull Then Return ""
+            Return Value.Value.ToString("s", CultureInfo.InvariantCulture)
+        End Function
     End Class
 
     ''' <summary>A block or unblock of a card, or of some of its permissions.</summary>
@@ -70,6 +107,13 @@ Namespace GHandShake
         Public From As New GBDate
         Public TTo As New GBDate
         Public WhitelistRecord As GWhiteListRecord
+
+        Friend Function ToXml() As XElement
+            Return <Blacklist><Action><%= Action.ToString() %></Action><Type><%= BlockingType.ToString() %></Type>
+                       <Reason><%= BlockingReason.ToString() %></Reason><Message><%= DisplayMessage %></Message>
+                       <From><%= GWhiteListRecord.WireDate(From) %></From><To><%= GWhiteListRecord.WireDate(TTo) %></To>
+                       <Expire><%= GWhiteListRecord.WireDate(Expire) %></Expire><%= WhitelistRecord.ToXml() %></Blacklist>
+        End Function
     End Class
 
     ''' <summary>One inquiry of a request.</summary>
@@ -82,6 +126,12 @@ Namespace GHandShake
         Public Status As GGlobal.EACHS2InquiryPermissionStatus
         Public From As GBDate
         Public TTo As GBDate
+
+        Friend Function ToXml() As XElement
+            Return <Inquiry><Type><%= Type.ToString() %></Type><Coding><%= CInt(Coding) %></Coding><UTID><%= UTID %></UTID>
+                       <UPID><%= UPID %></UPID><Options><%= Options.ToString() %></Options><Status><%= Status.ToString() %></Status>
+                       <From><%= GWhiteListRecord.WireDate(From) %></From><To><%= GWhiteListRecord.WireDate(TTo) %></To></Inquiry>
+        End Function
     End Class
 
     ''' <summary>The answer to an inquiry: the card (its ticket) and its permissions.</summary>
@@ -150,6 +200,22 @@ Namespace GHandShake
             node.ConvertFromXMLString(Xml)
             Return node
         End Function
+
+        ''' <summary>The answer of the server: one Inquiry element per inquiry, each with its Ticket.</summary>
+        Friend Shared Function FromXml(ByVal Answer As XElement, ByVal Text As String) As GHSHData
+            Dim data As New GHSHData With {.Xml = Text}
+            For Each i As XElement In Answer.<Inquiry>
+                Dim inquiry As New GInquiry With {.Type = CType([Enum].Parse(GetType(GGlobal.EACHS2InquiryType), i.<Type>.Value), GGlobal.EACHS2InquiryType)}
+                For Each t As XElement In i.<Ticket>
+                    Dim ticket As New GTicket With {.UTID = t.<UTID>.Value}
+                    [Enum].TryParse(t.<Status>.Value, ticket.DataCarrierStatus)
+                    ticket.Permissions.AddRange(t.<Permission>.Select(Function(p) GPermission.FromXml(p, inquiry.Type)))
+                    inquiry.Tickets.Add(ticket)
+                Next
+                data.Inquiries.Add(inquiry)
+            Next
+            Return data
+        End Function
     End Class
 
     ''' <summary>The outcome of a send.</summary>
@@ -178,6 +244,14 @@ Namespace GHandShake
         Public Sub New(ByVal CompanyCode As String)
             Me.CompanyCode = CompanyCode
         End Sub
+
+        ''' <summary>The request as it goes on the wire.</summary>
+        Friend Function ToXml() As XElement
+            Return <HS2Request><Company><%= CompanyCode %></Company>
+                       <%= BlackList.Select(Function(b) b.ToXml()) %>
+                       <%= WhiteList.Select(Function(w) w.ToXml()) %>
+                       <%= Inquiries.Select(Function(i) i.ToXml()) %></HS2Request>
+        End Function
     End Class
 
     Public Class GHS2Request
@@ -227,8 +301,59 @@ Namespace GHandShake
             Return Send(True).Status = GResponseView.StatusEnum.SendRecv_ok
         End Function
 
+        ''' <summary>
+        ''' Sends the request to the company's server (or drops it into its folder with the directory
+        ''' transport) and parses the answer. Every send waits for its answer: there is no queue, so
+        ''' Wait changes nothing. A refusal (the server's error text), an unreachable server or a
+        ''' missing config come back as the status and GBError.
+        ''' </summary>
         Public Function Send(ByVal Wait As Boolean) As GResponseView
-            Throw New NotImplementedException()
+            Dim response As New GResponseView
+            Dim watch As Stopwatch = Stopwatch.StartNew()
+            Dim config As GACHS2G7Config = GACHS2G7Config.Find(CompanyCode)
+            Answer = Nothing
+            response.StrSend = ToXml().ToString(SaveOptions.DisableFormatting)
+            If config Is Nothing Then
+                response.GBError = NewError("No handshake configuration for company " & CompanyCode, CompanyCode, "")
+            ElseIf config.HS2TransmitType = GGlobal.EACHS2TransmitType.Directory Then
+                Try
+                    File.WriteAllText(Path.Combine(GGBasic.LocalPath(config.HS2Directory.Value), Guid.NewGuid().ToString("N") & ".xml"), response.StrSend)
+                    response.Status = GResponseView.StatusEnum.SendRecv_ok
+                Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException
+                    response.GBError = NewError("Handshake folder not reachable", config.HS2Directory.Value, ex.Message)
+                End Try
+            Else
+                Dim server As String = config.HS2ServerName.Value & ":" & config.HS2ServerPort
+                Try
+                    Using client As New TcpClient()
+                        client.ReceiveTimeout = 30000
+                        client.Connect(config.HS2ServerName.Value, config.HS2ServerPort)
+                        Dim bytes() As Byte = Encoding.UTF8.GetBytes(response.StrSend)
+                        client.GetStream().Write(bytes, 0, bytes.Length)
+                        client.Client.Shutdown(SocketShutdown.Send)
+                        response.StrResponse = New StreamReader(client.GetStream(), Encoding.UTF8).ReadToEnd()
+                    End Using
+                    Dim xml As XElement = XElement.Parse(response.StrResponse)
+                    If xml.<Error>.Any() Then
+                        response.Status = GResponseView.StatusEnum.Refused
+                        response.GBError = NewError(xml.<Error>.Value, server, "")
+                    Else
+                        Answer = GHSHData.FromXml(xml, response.StrResponse)
+                        response.Status = GResponseView.StatusEnum.SendRecv_ok
+                    End If
+                Catch ex As Exception When TypeOf ex Is SocketException OrElse TypeOf ex Is IOException OrElse TypeOf ex Is XmlException
+                    response.Status = If(response.StrResponse = "", GResponseView.StatusEnum.Send_failed, GResponseView.StatusEnum.Recv_failed)
+                    response.GBError = NewError("Handshake server not reachable", server, ex.Message)
+                End Try
+            End If
+            response.ElapsedMilliSeconds = watch.ElapsedMilliseconds
+            Return response
+        End Function
+
+        Friend Shared Function NewError(ByVal Text As String, ByVal Info As String, ByVal System As String) As GError
+            Dim gerror As New GError
+            gerror.InitWithString(Text, GDeclaration.EErrorLevel.Error_Bad, "GHS2Request", "Send", Info, System)
+            Return gerror
         End Function
 
         ''' <summary>
@@ -253,7 +378,10 @@ Namespace GHandShake
 
         ''' <summary>Whether the server can be reached.</summary>
         Public Function Test() As Boolean
-            Throw New NotImplementedException()
+            Dim config As GACHS2G7Config = GACHS2G7Config.Find(CompanyCode)
+            If config Is Nothing Then Return False
+            If config.HS2TransmitType = GGlobal.EACHS2TransmitType.Directory Then Return Directory.Exists(GGBasic.LocalPath(config.HS2Directory.Value))
+            Return GGlobal.IsAlive(config.HS2ServerName.Value, config.HS2ServerPort).Status = GResponseView.StatusEnum.SendRecv_ok
         End Function
 
         Public Overrides Function ToString() As String
@@ -266,9 +394,13 @@ Namespace GHandShake
     ''' </summary>
     Public Class GHS2TaskRequest
         Public Shared _RetryDelayFailedInSeconds As Integer = 30
+        ''' <summary>The settings the task side sends with; Nothing when the company has none.</summary>
+        Friend Shared Config As GACHS2G7Config
 
+        ''' <summary>Starts the task side for the company: it reads the company's settings.</summary>
         Public Shared Sub Init(ByVal CompanyCode As String)
-            Throw New NotImplementedException()
+            Config = New GACHS2G7Config
+            If Not Config.ReadConfig(New GBString(CompanyCode)) Then Config = Nothing
         End Sub
     End Class
 
@@ -282,8 +414,27 @@ Namespace GHandShake
         Public HS2ServerPort As Integer
         Public ReadOnly HS2Directory As New GBString
 
+        ''' <summary>The company's settings from the G7 data (table HS2Config); False when it has none.</summary>
         Public Function ReadConfig(ByVal CompanyCode As GBString) As Boolean
-            Throw New NotImplementedException()
+            Dim rows As List(Of Object()) = GData.G7Database.Query("SELECT TransmitType, ServerName, ServerPort, Directory FROM HS2Config WHERE CompanyCode=@p0", CompanyCode.Value)
+            If rows.Count = 0 Then Return False
+            G7CompanyCode.Value = CompanyCode.Value
+            HS2TransmitType = CType(CInt(rows(0)(0)), GGlobal.EACHS2TransmitType)
+            HS2ServerName.Value = GData.G7Database.Text(rows(0)(1))
+            HS2ServerPort = If(IsDBNull(rows(0)(2)), 0, CInt(rows(0)(2)))
+            HS2Directory.Value = GData.G7Database.Text(rows(0)(3))
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' The settings a request of the company uses: those the loading library hands out
+        ''' (GSDControl.GGSDHS2.GetHandshakeConfig, which a forced config overrides), else the company's own.
+        ''' </summary>
+        Friend Shared Function Find(ByVal CompanyCode As String) As GACHS2G7Config
+            Dim library As Type = Type.GetType("GSDControl.GGSDHS2, GSDControl")
+            If library IsNot Nothing Then Return CType(library.GetMethod("GetHandshakeConfig").Invoke(Nothing, {CompanyCode}), GACHS2G7Config)
+            Dim config As New GACHS2G7Config
+            Return If(config.ReadConfig(New GBString(CompanyCode)), config, Nothing)
         End Function
     End Class
 

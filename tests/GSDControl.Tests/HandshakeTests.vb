@@ -23,6 +23,7 @@ Friend Class HS2ServerProcess
         Server = Process.Start(New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "HS2Server.exe") & """ " & Port & " """ & seedFile & """") With {
             .UseShellExecute = False, .RedirectStandardOutput = True})
         Assert.StartsWith("HS2 server listening", Server.StandardOutput.ReadLine())
+        File.Delete(seedFile)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -54,11 +54,16 @@ Public Class HandshakeTests
     Private ReadOnly HS2 As GGSDHS2
 
     Public Sub New()
-        Site = New Site("INSERT INTO HS2Config VALUES ('SKI', 1, '127.0.0.1', " & Server.Port & ", NULL)")
-        SD = Site.Started()
-        SD.GGSDC.bHS2Control = True
-        HS2 = SD.GGSDHS2
-        Assert.True(HS2.Init())
+        Try
+            Site = New Site("INSERT INTO HS2Config VALUES ('SKI', 1, '127.0.0.1', " & Server.Port & ", NULL)")
+            SD = Site.Started()
+            SD.GGSDC.bHS2Control = True
+            HS2 = SD.GGSDHS2
+            Assert.True(HS2.Init())
+        Catch
+            Server.Dispose() ' xunit does not dispose a test that failed to start
+            Throw
+        End Try
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -113,16 +113,16 @@ Public Class GGSD370
         EndTransaction = MDB.EndTransaction(result)
         If (Not EndTransaction) AndAlso (UpgradeSupport.GBasicGBGlobal_definst.GB.Error.ErrNumber = 10) Then _isConnected = False
     End Function
-    Public Function ExecuteQueryWithResult(ByRef Query As String, ByRef Result As GMDBResultSet, ByRef Nbr As Integer) As Boolean
-        ExecuteQueryWithResult = MDB.ExecuteQueryWithResult(Query, Result, Nbr)
+    Public Function ExecuteQueryWithResult(ByRef Query As String, ByRef Result As GMDBResultSet, ByRef Nbr As Integer, ByVal ParamArray Values() As Object) As Boolean
+        ExecuteQueryWithResult = MDB.ExecuteQueryWithResult(Query, Result, Nbr, Values)
         If (Not ExecuteQueryWithResult) AndAlso (UpgradeSupport.GBasicGBGlobal_definst.GB.Error.ErrNumber = 10) Then _isConnected = False
     End Function
     Public Function ExecuteQueryWithResultNoNbr(ByRef Query As String, ByRef Result As GMDBResultSet) As Boolean
         ExecuteQueryWithResultNoNbr = MDB.ExecuteQueryWithResultNoNbr(Query, Result)
         If (Not ExecuteQueryWithResultNoNbr) AndAlso (UpgradeSupport.GBasicGBGlobal_definst.GB.Error.ErrNumber = 10) Then _isConnected = False
     End Function
-    Friend Function ExecuteQuery(ByVal query As String) As Boolean
-        ExecuteQuery = MDB.ExecuteQuery(query)
+    Friend Function ExecuteQuery(ByVal query As String, ByVal ParamArray Values() As Object) As Boolean
+        ExecuteQuery = MDB.ExecuteQuery(query, Values)
         If (Not ExecuteQuery) AndAlso (UpgradeSupport.GBasicGBGlobal_definst.GB.Error.ErrNumber = 10) Then _isConnected = False
     End Function
     Public Function DisconnectSD370() As Boolean

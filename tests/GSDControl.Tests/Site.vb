@@ -56,6 +56,20 @@ Friend Class Site
         Return sd
     End Function
 
+    ''' <summary>
+    ''' Statements on the site's SD370 stand-ins, which make-sd370.sh makes first for the companies
+    ''' with a DAZ server and database.
+    ''' </summary>
+    Public Sub SD370(ParamArray statements() As String)
+        Using script As Process = Process.Start(New ProcessStartInfo("bash", """" & Path.Combine(Root, "example", "make-sd370.sh") & """ """ & Folder & """") With {.UseShellExecute = False})
+            script.WaitForExit()
+            Assert.Equal(0, script.ExitCode)
+        End Using
+        For Each file As String In Directory.GetFiles(Path.Combine(Folder, "SD370"), "*.db")
+            Execute(file, statements)
+        Next
+    End Sub
+
     Public Sub G7(ParamArray statements() As String)
         Execute(Path.Combine(Folder, "G7", "G7.db"), statements)
     End Sub

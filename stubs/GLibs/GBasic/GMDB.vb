@@ -133,12 +133,13 @@ Namespace GBasic
         End Function
 
         ''' <summary>
-        ''' Runs a query and reads its whole result. Nbr is the number of rows; Result stands on the
-        ''' first row, and is there even when no row came back.
+        ''' Runs a query (its values, if any, as in ExecuteQueryWithParameters) and reads its whole
+        ''' result. Nbr is the number of rows; Result stands on the first row, and is there even when
+        ''' no row came back.
         ''' </summary>
-        Public Function ExecuteQueryWithResult(ByRef Query As String, ByRef Result As GMDBResultSet, ByRef Nbr As Integer) As Boolean
+        Public Function ExecuteQueryWithResult(ByRef Query As String, ByRef Result As GMDBResultSet, ByRef Nbr As Integer, ByVal ParamArray Values() As Object) As Boolean
             Nbr = 0
-            If Not ExecuteQueryWithResultNoNbr(Query, Result) Then Return False
+            If Not ExecuteQueryWithParameters(Query, Result, Values) Then Return False
             Nbr = Result.RowCount
             Return True
         End Function

@@ -2,10 +2,10 @@ Imports System.IO
 Imports GSDControl
 
 ''' <summary>
-''' Makes a site (make-site.sh with site.sql) in the folder given, or a temporary one, starts the
-''' library on it as the cash desk does and runs a few jobs: it stores a customer type, a validity,
-''' a ticket and their links, decodes the keycard codes of that ticket, finds its control data and
-''' checks a serial number.
+''' Makes a site (make-site.sh with site.sql and site.sd370.sql) in the folder given, or a temporary
+''' one, starts the library on it as the cash desk does and runs a few jobs: it stores a customer type,
+''' a validity, a ticket and their links, decodes the keycard codes of that ticket, finds its control
+''' data, checks a serial number and lists the cash desks of the SD370 central database.
 ''' </summary>
 Module Example
 
@@ -15,8 +15,8 @@ Module Example
             here = Path.GetDirectoryName(here.TrimEnd("/"c))
         End While
         Dim site As String = If(args.Length > 0, Path.GetFullPath(args(0)), Path.Combine(Path.GetTempPath(), "gsd-example-" & Guid.NewGuid().ToString("N")))
-        Using script As Process = Process.Start(New ProcessStartInfo("bash", String.Format("""{0}"" ""{1}"" ""{2}""",
-            Path.Combine(here, "make-site.sh"), site, Path.Combine(here, "site.sql"))) With {.UseShellExecute = False})
+        Using script As Process = Process.Start(New ProcessStartInfo("bash", String.Format("""{0}"" ""{1}"" ""{2}"" ""{3}""",
+            Path.Combine(here, "make-site.sh"), site, Path.Combine(here, "site.sql"), Path.Combine(here, "site.sd370.sql"))) With {.UseShellExecute = False})
             script.WaitForExit()
             If script.ExitCode <> 0 Then Return 1
         End Using
@@ -74,6 +74,13 @@ Module Example
             Console.WriteLine("Serial number " & text & ": " & If(GGSDControl.CheckSerialNumber(text, chipId, serial, key),
                               "valid, chip " & chipId & ", serial " & serial & ", key " & key, "invalid"))
         Next
+
+        ' The company's DAZ (SD370) shares domain 1 with the local data.
+        If sd.GGSD370.InitSD370("SKI") Then
+            Console.WriteLine("SD370 cash desks: " & String.Join(", ", sd.GGSD370.GetAllDAZAndCashDeskNames()))
+        Else
+            Console.WriteLine("SD370: " & sd.GGSDC.Error.Message.Message)
+        End If
         Return 0
     End Function
 

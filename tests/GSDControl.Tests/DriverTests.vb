@@ -82,4 +82,20 @@ Public Class DriverTests
         Assert.Equal("", request.SerialNumber.Value)
     End Sub
 
+    <Fact>
+    Public Sub ConnectDBAllConnectsTheSki370Database()
+        Dim site As New Site(Data.CompanyOption("SCDCompany"))
+        site.Local("INSERT INTO ACSkiCompany (SDCompanyCode, GCompanyCode, DAZServer, DAZDatabase) VALUES (10, 'SKI', 'srv', 'SD370')")
+        site.SD370("INSERT INTO ACSkiDomain VALUES (1, 10, 'Alpha', 7, NULL)")
+        Dim sd As GSDGlobal = site.Started()
+        Assert.True(sd.GGSDC.ConnectDBAll())
+        Assert.True(sd.GGSD370.IsConnected)
+        sd.GGSDC.DisconnectDBAll()
+        Assert.False(sd.GGSD370.IsConnected)
+        ' An SD370 sharing no domain with the local data is refused.
+        site.SD370("DELETE FROM ACSkiDomain")
+        Assert.False(sd.GGSDC.ConnectDBAll())
+        Assert.False(sd.GGSD370.IsConnected)
+    End Sub
+
 End Class

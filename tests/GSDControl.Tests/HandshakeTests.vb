@@ -35,13 +35,13 @@ End Class
 
 ''' <summary>
 ''' Every GGSDHS2 job against the HS2 server: card 5-abc123 (UTID 05ABC123) with two permissions and two
-''' transactions, card 5-empty without permissions. Handshake control is set by hand.
+''' transactions, card 5-empty without permissions. Company SKI allows SHS2Config: Init loads the HSH2 driver.
 ''' </summary>
 Public Class HandshakeTests
     Implements IDisposable
     Private Const Seed As String = "<Cards><Card UTID='05ABC123'>" &
         "<Permission UPID='5_007_1' Ticket='SKI1' End='2026-04-30' Used='true' LastDate='2026-01-03' Duration='5 2' Point='100 30'/>" &
-        "<Permission UPID='5_007_2' Ticket='SKI2' End='2026-04-30' Used='false' Time='600 45'/>" &
+        "<Permission UPID='5_007_2' Ticket='SKI2' End='2099-12-31' Used='false' Time='600 45'/>" &
         "<Transaction Date='2026-01-03T09:15:00' UPID='5_007_1' Area='Alpha' Gate='G1' Checkpoint='CP1' Direction='Entry'/>" &
         "<Transaction Date='2026-01-04T10:20:00' UPID='5_007_1' Area='Alpha' Gate='G2' Checkpoint='CP2' Direction='Exit'/>" &
         "</Card><Card UTID='05EMPTY'/></Cards>"
@@ -55,11 +55,9 @@ Public Class HandshakeTests
 
     Public Sub New()
         Try
-            Site = New Site("INSERT INTO HS2Config VALUES ('SKI', 1, '127.0.0.1', " & Server.Port & ", NULL)")
+            Site = New Site(Data.CompanyOption("SHS2Config"), "INSERT INTO HS2Config VALUES ('SKI', 1, '127.0.0.1', " & Server.Port & ", NULL)")
             SD = Site.Started()
-            SD.GGSDC.bHS2Control = True
             HS2 = SD.GGSDHS2
-            Assert.True(HS2.Init())
         Catch
             Server.Dispose() ' xunit does not dispose a test that failed to start
             Throw
@@ -219,5 +217,54 @@ Public Class HandshakeTests
             GGSDHS2.ForceConfighandshake(Nothing)
         End Try
         Assert.False(HS2.UnBlockTicket("SKI", Coding, "05UNKNOWN"))
+    End Sub
+
+    <Fact>
+    Public Sub TheHandshakeDriverReadsABarcodesPermissions()
+        Assert.Equal(GAccessControl.AccessControlTypeEnum.HSH2, GAccessControl.CurrentAccessControlType)
+        Dim serial As DataCarrierIdView = Nothing
+        Dim response As PermissionResponseView = GAccessControl.ReadPermissionsBarCode("SKI", "5-abc123", serial)
+        Assert.True(response.RequestStatus.Value)
+        Assert.Equal(UTID, serial.ToHandshakeUTID())
+        response = PermissionResponseView.Deserialize(response.Serialize())
+        Assert.Equal({"5_007_1", "5_007_2"}, response.Permissions.Select(Function(p) p.Id))
+        Assert.Equal({"SKI1", "SKI2"}, response.Permissions.Select(Function(p) p.TicketCode & p.TicketUsage))
+        Assert.Equal({#4/30/2026#, #12/31/2099#}, response.Permissions.Select(Function(p) p.EndValidityDate))
+        Assert.False(GAccessControl.ReadPermissionsBarCode("SKI", "5-unknown", serial).RequestStatus.Value)
+    End Sub
+
+    <Fact>
+    Public Sub PermissionRulesOnTheServersPermissions()
+        Dim serial As DataCarrierIdView = Nothing
+        Dim used As PermissionView = GAccessControl.ReadPermissionsBarCode("SKI", "5-abc123", serial).Permissions(0)
+        Dim unused As PermissionView = GAccessControl.ReadPermissionsBarCode("SKI", "5-abc123", serial).Permissions(1)
+        ' Valid up to the end of its last day.
+        Assert.True(used.IsValid(#4/30/2026 11:00:00 PM#))
+        Assert.False(used.IsValid(#5/1/2026#))
+        Assert.False(used.IsValidNow(Now))
+        Assert.True(unused.IsValidNow(Now))
+        Assert.True(used.IsUsedThisDay(#1/3/2026 5:00:00 PM#))
+        Assert.False(used.IsUsedThisDay(#1/4/2026#))
+        Assert.False(unused.IsUsedThisDay(#1/3/2026#))
+        Dim ticket As New GDevice.GRTicketCode
+        unused.UpdateRTicket(ticket)
+        Assert.Equal("5_007_2", ticket.PermissionUPID)
+    End Sub
+
+    <Fact>
+    Public Sub ARequestsPermissionsAreCancelledOnTheServer()
+        Dim request As New GDevice.GRequest
+        request.CompanyCode.Value = "SKI"
+        request.SerialNumberToCheck.Value = "5-abc123"
+        request.RTicketsCodes.Add(New GDevice.GRTicketCode With {.PermissionUPID = "5_007_1"})
+        request.RTicketsCodes.Add(New GDevice.GRTicketCode With {.PermissionUPID = "5_007_2"})
+        Assert.True(GAccessControl.CancelAllPermissionsInRequest(request))
+        Assert.Equal("5-abc123", request.SerialNumber.Value)
+        Assert.Equal({True, True}, Permissions().Select(Function(p) p.Blocked))
+
+        request.RTicketsCodes.Add(New GDevice.GRTicketCode With {.PermissionUPID = "9_9_9"})
+        Assert.False(GAccessControl.CancelAllPermissionsInRequest(request))
+        Assert.Equal(GDevice.GDeclaration.ERequestStatus.Rejected, request.Status)
+        Assert.Equal("Unknown permission 9_9_9 on card 05ABC123", request.StatusText)
     End Sub
 End Class

@@ -1,6 +1,5 @@
 Imports System.IO
 Imports GBasic
-Imports Mono.Data.Sqlite
 Imports Xunit
 
 ''' <summary>
@@ -23,13 +22,7 @@ Public Class SD370Tests
     End Sub
 
     Private Function SD370Value(query As String) As Object
-        Using connection As New SqliteConnection("Data Source=" & Path.Combine(Site.Folder, "SD370", "srv_SD370.db") & ";Version=3")
-            connection.Open()
-            Using command As SqliteCommand = connection.CreateCommand()
-                command.CommandText = query
-                Return command.ExecuteScalar()
-            End Using
-        End Using
+        Return Site.Value(Path.Combine(Site.Folder, "SD370", "srv_SD370.db"), query)
     End Function
 
     <Fact>

@@ -84,7 +84,12 @@ Friend Class Site
 
     ''' <summary>The first column of the first row of a query on the working database.</summary>
     Public Function LocalValue(query As String) As Object
-        Using connection As New SqliteConnection("Data Source=" & Path.Combine(Folder, "G", "DB", "GSDControl.MDB") & ";Version=3")
+        Return Value(Path.Combine(Folder, "G", "DB", "GSDControl.MDB"), query)
+    End Function
+
+    ''' <summary>The first column of the first row of a query on a database file.</summary>
+    Public Shared Function Value(fileName As String, query As String) As Object
+        Using connection As New SqliteConnection("Data Source=" & fileName & ";Version=3")
             connection.Open()
             Using command As SqliteCommand = connection.CreateCommand()
                 command.CommandText = query

@@ -105,6 +105,6 @@ Public Class DataCarrierIdView
     End Function
 
     Public Overrides Function GetHashCode() As Integer
-        Return Me.ToString().GetHashCode()
+        Return StringComparer.OrdinalIgnoreCase.GetHashCode(Me.ToString())
     End Function
 End Class

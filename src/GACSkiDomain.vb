@@ -398,18 +398,19 @@ Public Class GACSkiDomain
     End Function
 
     ''' <summary>
-    ''' Follows parent-to-child links depth first. Each nested level starts scanning at the index of
-    ''' the link that led to it.
+    ''' Follows parent-to-child links depth first. Each nested level scans all links; iIndex counts
+    ''' the levels, and a path longer than the link list repeats a link, so it stops there.
     ''' </summary>
     Private Shared Function CheckDomainsLink(ByVal links As GACSkiDomainLinks(), ByVal SDDomainCodeParent As Short, ByVal SDDomainCodeChild As Short, iIndex As Integer) As Boolean
-        For i As Integer = iIndex To links.Length - 1
+        If iIndex > links.Length Then Return False
+        For i As Integer = 0 To links.Length - 1
             Dim link As GACSkiDomainLinks = links(i)
             If link.SDDomainCodeParent = SDDomainCodeParent Then
                 If link.SDDomainCodeChild = SDDomainCodeChild Then
                     Return True
                 Else
                     ' recursive check
-                    If CheckDomainsLink(links, link.SDDomainCodeChild, SDDomainCodeChild, i) Then
+                    If CheckDomainsLink(links, link.SDDomainCodeChild, SDDomainCodeChild, iIndex + 1) Then
                         Return True
                     End If
                 End If

@@ -116,7 +116,7 @@ Public Class GACSkiPool
             ret = GGlobal.MDB.BeginTransaction()
         End If
         ResetAllSkiPool()
-        If pools.Length > 0 Then
+        If ret AndAlso pools.Length > 0 Then
             ret = GACSkiPool.DeleteAll(New GBString(pools(0).CompanyCode.Value), False)
             For Each p As GACSkiPool In pools
                 ' After the first failure the remaining inserts are skipped.
@@ -236,11 +236,11 @@ Public Class GACSkiPool
 
         Dim firstEmitDomain As Short
 
-        ' The reference domain comes from the first row of the whole table, which may belong to
-        ' another company. The result is True if this company has any row whose issuing domain
-        ' differs from it.
-        If _allACSkiPool.Count = 0 Then Return False
-        firstEmitDomain = _allACSkiPool(0).SDDomainEmit
+        ' The reference domain comes from the first row of this company. The result is True if
+        ' this company has any row whose issuing domain differs from it.
+        Dim emitDomains As Short() = GetAllEmitDomain(CompanyCode)
+        If emitDomains.Length = 0 Then Return False
+        firstEmitDomain = emitDomains(0)
 
         For Each p As GACSkiPool In _allACSkiPool
             If p.CompanyCode.Value = CompanyCode AndAlso Not firstEmitDomain = p.SDDomainEmit Then

@@ -33,6 +33,7 @@ Public Class GGSD370
     ''' Every call creates a new GMDB; the login is always SqlLogin from the common config.
     ''' </summary>
     Private Function ConnectDB(ByVal dazPassword As String) As Boolean
+        If (MDB IsNot Nothing) Then MDB.Dispose()
         MDB = New GBasic.GMDB()
         _isConnected = MDB.Init(DSN, GBasic.GDeclaration.EDBJob.ModeBatch, GGlobal.GSDControlI.CommonConfig.SqlLogin, dazPassword)
 

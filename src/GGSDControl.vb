@@ -279,7 +279,7 @@ Public Class GGSDControl
 				Request.ContractCustomerCode.Value = iContractCustomerCode.Value
 			If iPriceGroupCode IsNot Nothing Then _
 				Request.PriceGroupCode.Value = iPriceGroupCode.Value
-			If iMoreInfoCode IsNot Nothing Or iMoreInfoValue IsNot Nothing Then _
+			If iMoreInfoCode IsNot Nothing And iMoreInfoValue IsNot Nothing Then _
 				Request.AddMoreInfo(iCompanyCode.Value, iMoreInfoCode.Value, iMoreInfoValue.Value)
 
 			If bSuccess Then
@@ -579,6 +579,7 @@ Public Class GGSDControl
 	End Function
 
 	Public Function ConnectDB() As Boolean
+		If Not MDB Is Nothing Then MDB.Dispose()
 		MDB = New GBasic.GMDB
 		Return MDB.Init(DSN)
 	End Function

@@ -359,7 +359,7 @@ Public Class GGSDHS2
     ''' <returns>True if get permission correctly else False</returns>
     ''' <remarks>Process after call method <seealso cref="GetAllPermissions">GetAllPermissions</seealso>.</remarks>
     Public Function GetPermission(ByRef UPId As String, ByRef Permission As GHandShake.GPermission) As Boolean
-        GetPermission = AnswerHSHData IsNot Nothing
+        GetPermission = AnswerHSHData IsNot Nothing AndAlso CurrentTicket IsNot Nothing
         If GetPermission Then
             ' This walks CurrentTicket's first/next sequence, the same one GetFirstPermission and
             ' GetNextPermission use. It needs a prior successful inquiry that set CurrentTicket.

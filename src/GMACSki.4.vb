@@ -392,6 +392,7 @@ Partial Friend Class GMACSki
             ACSkiCustomerTypeLinks.Add(ACSkiCustomerTypeLink)
             myResult.MoveNext()
         End While
+        myResult.Close()
 
         GetAllCustomerTypeLink = True
     End Function
@@ -486,6 +487,7 @@ Partial Friend Class GMACSki
             ACSkiValidityLinks.Add(ACSkiValidityLink)
             myResult.MoveNext()
         End While
+        myResult.Close()
         GetAllValidityLink = True
     End Function
 #End Region

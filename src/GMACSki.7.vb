@@ -479,11 +479,13 @@ Partial Friend Class GMACSki
         ' An id counts as used if it matches another ticket's TicketId or its DepotTicketId.
         ' excludedInternalref lets the ticket being edited skip itself.
         GGlobal.MDB.ExecuteQueryWithResult("SELECT * FROM ACSKITicket WHERE TicketId=" & ticketId & " AND SDInternalRef<>" & excludedInternalref, rsTemp, NbRows)
+        If Not rsTemp Is Nothing Then rsTemp.Close()
         If NbRows > 0 Then
             Return True
         End If
 
         GGlobal.MDB.ExecuteQueryWithResult("SELECT * FROM ACSKITicket WHERE DepotTicketId=" & ticketId & " AND SDInternalRef<>" & excludedInternalref, rsTemp, NbRows)
+        If Not rsTemp Is Nothing Then rsTemp.Close()
         If NbRows > 0 Then
             Return True
         End If

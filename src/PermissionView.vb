@@ -89,7 +89,7 @@ Public MustInherit Class PermissionView
         If IsKnownStartValididityDate AndAlso StartValididityDate > dateHour Then
             result = False
         Else
-            result = IsValid(Now)
+            result = IsValid(dateHour)
         End If
         Return result
     End Function

@@ -88,6 +88,7 @@ Public Class ControlDataTests
         Assert.Equal(3S, answer.ACSkiDomainTicket.SDDomainCode)
         Assert.Equal(1S, answer.ACSkiDomainEmit.SDDomainCode)
         Assert.Equal(10, answer.EmitCompanyId)
+        Assert.True(SD.GGSDC.FindControlDataFromG7(company, New GBasic.GBString("SKI1"), Nothing, Nothing, New GBasic.GBString("PHOTO"), Nothing, answer))
         Assert.False(SD.GGSDC.FindControlDataFromG7(Nothing, New GBasic.GBString("SKI1"), Nothing, Nothing, Nothing, Nothing, answer))
     End Sub
 

@@ -128,6 +128,7 @@ Public Class HandshakeTests
         Assert.Equal({100, 30}, {purchased, used})
         Assert.False(HS2.GetCredit("SKI", Coding, UTID, "9_9_9", GData.GDeclaration.ETicketPermissionType.Points_of_granted_tickets, purchased, used))
         Assert.False(HS2.GetCredit("SKI", Coding, UTID, "5_007_1", GData.GDeclaration.ETicketPermissionType.No_permission, purchased, used))
+        Assert.False(HS2.GetPermission("5_007_1", Nothing))
     End Sub
 
     <Fact>

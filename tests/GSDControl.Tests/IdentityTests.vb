@@ -45,6 +45,7 @@ Public Class IdentityTests
         Assert.True(id.Equals(CObj(New DataCarrierIdView("5-ABC"))))
         Assert.False(id.Equals(New DataCarrierIdView("6-abc")))
         Assert.False(id.Equals(CObj("5-abc")))
+        Assert.Contains(New DataCarrierIdView("5-ABC"), New HashSet(Of DataCarrierIdView) From {id})
     End Sub
 
     <Fact>

@@ -67,6 +67,8 @@ Public Class MasterDataTests
         Assert.True(found.Delete(True))
         Assert.True(GACSkiPool.SaveAll({Pool("SKI", 1, 3)}, True))
         Assert.False(GACSkiPool.MultiActivity("SKI"))
+        Assert.True(GACSkiPool.SaveAll({Pool("BIKE", 1, 2)}, True))
+        Assert.False(GACSkiPool.MultiActivity("SKI"))
         Assert.False(SD.GGSDC.FindCompanySD(New GBasic.GBString("OTHER"), companies))
     End Sub
 

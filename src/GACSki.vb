@@ -135,7 +135,7 @@ Public Class GACSkiNoConsTimeCredit
 
         If ACSkiValidity_SDInternalRef = 0 Then
             GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, Error_Renamed.EMandatoryACSkiValidity_SDInternalRef, _
-                                                0, GBasic.GDeclaration.EErrorLevel.ERRORLEVEL_FATAL, TypeName(Me), _
+                                                0, GBasic.GDeclaration.EErrorLevel.ElFatal, TypeName(Me), _
                                                 "Mandatory")
             lRetour = False
         End If
@@ -721,7 +721,7 @@ Public Class GACSkiMultiCredit
 
         If ACSkiValidity_SDInternalRef = 0 Then
             GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, Error_Renamed.EMandatoryACSkiValidity_SDInternalRef, _
-                                                0, GBasic.GDeclaration.EErrorLevel.ERRORLEVEL_FATAL, TypeName(Me), _
+                                                0, GBasic.GDeclaration.EErrorLevel.ElFatal, TypeName(Me), _
                                                 "Mandatory")
             lRetour = False
         End If
@@ -912,7 +912,7 @@ Public Class GACSkiPointCredit
 
         If ACSkiValidity_SDInternalRef = 0 Then
             GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, Error_Renamed.EMandatoryACSkiValidity_SDInternalRef, _
-                                                0, GBasic.GDeclaration.EErrorLevel.ERRORLEVEL_FATAL, TypeName(Me), _
+                                                0, GBasic.GDeclaration.EErrorLevel.ElFatal, TypeName(Me), _
                                                 "Mandatory")
             lRetour = False
         End If
@@ -1006,7 +1006,7 @@ Public Class GACSkiSection
         ' be added.
         If SDCode = 0 Then
             GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, Error_Renamed.EMandatorySDSection, _
-                                                0, GBasic.GDeclaration.EErrorLevel.ERRORLEVEL_FATAL, _
+                                                0, GBasic.GDeclaration.EErrorLevel.ElFatal, _
                                                 TypeName(Me), "Mandatory")
             lRetour = False
         End If
@@ -1397,7 +1397,7 @@ Public Class GACSkiSectionCredit
 
         If ACSkiValidity_SDInternalRef = 0 Then
             GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, Error_Renamed.EMandatoryACSkiValidity_SDInternalRef, _
-                                                0, GBasic.GDeclaration.EErrorLevel.ERRORLEVEL_FATAL, TypeName(Me), _
+                                                0, GBasic.GDeclaration.EErrorLevel.ElFatal, TypeName(Me), _
                                                 "Mandatory")
             lRetour = False
         End If

@@ -188,7 +188,7 @@ Public Class GACSkiTicket
         GoodToGo = True
 
         If SDInternalRef = 0 Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 9, Error_Renamed.EMandatorySDInternalRef, GBasic.GDeclaration.EErrorLevel.ELError, "GACSkiTicket", "Mandatory", "", "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 9, Error_Renamed.EMandatorySDInternalRef, GBasic.GDeclaration.EErrorLevel.ElError, "GACSkiTicket", "Mandatory", "", "", 0, "")
             GoodToGo = False
         End If
 

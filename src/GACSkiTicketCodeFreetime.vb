@@ -78,7 +78,7 @@ Public Class GACSkiTicketCodeFreetime
         GoodToGo = True
 
         If SDInternalRef = 0 Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EMandatorySDInternalRef, GBasic.GDeclaration.EErrorLevel.ELError, "GACSkiTicketCodeFreetime", "Mandatory", "", "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EMandatorySDInternalRef, GBasic.GDeclaration.EErrorLevel.ElError, "GACSkiTicketCodeFreetime", "Mandatory", "", "", 0, "")
             GoodToGo = False
         End If
 

@@ -212,7 +212,7 @@ Public Class GACSkiTicketCodeStandard
         GoodToGo = True
 
         If SDInternalRef = 0 Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EMandatorySDInternalRef, GBasic.GDeclaration.EErrorLevel.ELError, "GACSkiTicketCodeStandard", "Mandatory", "", "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EMandatorySDInternalRef, GBasic.GDeclaration.EErrorLevel.ElError, "GACSkiTicketCodeStandard", "Mandatory", "", "", 0, "")
             GoodToGo = False
         End If
 

@@ -89,7 +89,7 @@ Public Class GACSkiTicketCodeTemposki
         GoodToGo = True
 
         If SDInternalRef = 0 Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EMandatorySDInternalRef, GBasic.GDeclaration.EErrorLevel.ELError, "GACSkiTicketCodeTemposki", "Mandatory", "", "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EMandatorySDInternalRef, GBasic.GDeclaration.EErrorLevel.ElError, "GACSkiTicketCodeTemposki", "Mandatory", "", "", 0, "")
             GoodToGo = False
         End If
 

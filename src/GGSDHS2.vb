@@ -434,7 +434,7 @@ Public Class GGSDHS2
         If Vw.Value = False Then
             ' Failures are recorded in GSDControlI.Error before returning Nothing, so callers only
             ' need to test for Nothing.
-            GSDControlI.Error.InitWithString(Vw.ErrorMessage, GBasic.GDeclaration.EErrorLevel.Error_Bad, Me.GetType().ToString(), System.Reflection.MethodBase.GetCurrentMethod().Name, Vw.ErrorCode, "", 0, "")
+            GSDControlI.Error.InitWithString(Vw.ErrorMessage, GBasic.GDeclaration.EErrorLevel.ElError, Me.GetType().ToString(), System.Reflection.MethodBase.GetCurrentMethod().Name, Vw.ErrorCode, "", 0, "")
             Return Nothing
         End If
 
@@ -681,9 +681,9 @@ Public Class GGSDHS2
             Return True
         Else
             If BResponse.GBError IsNot Nothing Then
-                GSDControlI.Error.InitWithString(BResponse.GBError.message.Message, GBasic.GDeclaration.EErrorLevel.Error_Bad, Me.GetType().ToString(), System.Reflection.MethodBase.GetCurrentMethod().Name, BResponse.GBError.Info, BResponse.GBError.System, 0, "")
+                GSDControlI.Error.InitWithString(BResponse.GBError.message.Message, GBasic.GDeclaration.EErrorLevel.ElError, Me.GetType().ToString(), System.Reflection.MethodBase.GetCurrentMethod().Name, BResponse.GBError.Info, BResponse.GBError.System, 0, "")
             Else
-                GSDControlI.Error.InitWithString("", GBasic.GDeclaration.EErrorLevel.Error_Bad, Me.GetType().ToString(), System.Reflection.MethodBase.GetCurrentMethod().Name, "", "", 0, "")
+                GSDControlI.Error.InitWithString("", GBasic.GDeclaration.EErrorLevel.ElError, Me.GetType().ToString(), System.Reflection.MethodBase.GetCurrentMethod().Name, "", "", 0, "")
             End If
             Return False
         End If
@@ -839,7 +839,7 @@ Public Class GGSDHS2
 
             Vw = New ValidationView(False, MMessage.FindMessage(MyDomain, ELabel.EHS2ServerNotAccessible))
 
-            GSDControlI.Error.Init(MMessage, MyDomain, ELabel.EHS2ServerNotAccessible, GBasic.GDeclaration.EErrorLevel.Error_Bad, Me.GetType().Name, System.Reflection.MethodBase.GetCurrentMethod().Name, strServerInfo, "", 0, "")
+            GSDControlI.Error.Init(MMessage, MyDomain, ELabel.EHS2ServerNotAccessible, GBasic.GDeclaration.EErrorLevel.ElError, Me.GetType().Name, System.Reflection.MethodBase.GetCurrentMethod().Name, strServerInfo, "", 0, "")
 
             Return Vw
         End If

@@ -288,7 +288,7 @@ Partial Friend Class GMACSki
 		End If
 		
 		If Not FindTicketCodeStandard Then
-			GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, GMACSki.Error_Renamed.EFindTicketCodeStandard, GBasic.GDeclaration.EErrorLevel.ESError, "GMACSki", "FindTicketCodeStandard", "", "", 0, "")
+			GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, GMACSki.Error_Renamed.EFindTicketCodeStandard, GBasic.GDeclaration.EErrorLevel.ElError, "GMACSki", "FindTicketCodeStandard", "", "", 0, "")
 		End If
 		
 		' The result set is closed whether or not a row was found.
@@ -330,7 +330,7 @@ Partial Friend Class GMACSki
 		End If
 		
 		If Not StdError Then
-			GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, GMACSki.Error_Renamed.EAddNewDomainLinks, GBasic.GDeclaration.EErrorLevel.ESError, "GMACSki", "AddNewDomainLinks", "", "", 0, "")
+			GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, GMACSki.Error_Renamed.EAddNewDomainLinks, GBasic.GDeclaration.EErrorLevel.ElError, "GMACSki", "AddNewDomainLinks", "", "", 0, "")
 		End If
 		
 		AddNewDomainLinks = StdError
@@ -467,7 +467,7 @@ Partial Friend Class GMACSki
 			rdoTemp.Close()
 		End If
         If Not FindChipTypeByCompany Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, GMACSki.Error_Renamed.FindChipTypeByCompany, GBasic.GDeclaration.EErrorLevel.ESError, "GMACSki", "FindChipTypeByCompany", "", "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, GMACSki.Error_Renamed.FindChipTypeByCompany, GBasic.GDeclaration.EErrorLevel.ElError, "GMACSki", "FindChipTypeByCompany", "", "", 0, "")
         End If
 
 

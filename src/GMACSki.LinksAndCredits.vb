@@ -133,7 +133,7 @@ Partial Class GMACSki
 
         ' A failed query and a missing row both record the same not-found code. The caller cannot
         ' tell them apart from the return value.
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EFindCustomerTypeLink, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "FindCustomerTypeLink", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EFindCustomerTypeLink, GBasic.GDeclaration.EErrorLevel.ElError, "GMACSki", "FindCustomerTypeLink", "", "", 0, "")
 
         ' The result set is closed on both paths whenever the query produced one. This happens
         ' after any error is recorded.
@@ -295,7 +295,7 @@ Partial Class GMACSki
 
 
         ' A failed query and a missing row both record the validity-link not-found code.
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EFindValidityLink, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "FindValidityLink", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EFindValidityLink, GBasic.GDeclaration.EErrorLevel.ElError, "GMACSki", "FindValidityLink", "", "", 0, "")
 
         If Not LResult Is Nothing Then LResult.Close()
 
@@ -359,7 +359,7 @@ Partial Class GMACSki
 
         ' The credit methods record an error on failure, including a failure to open the
         ' transaction. The link methods only return False.
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EAddNewTimeCredit, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "AddNewTimeCredit", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EAddNewTimeCredit, GBasic.GDeclaration.EErrorLevel.ElError, "GMACSki", "AddNewTimeCredit", "", "", 0, "")
 
         AddNewTimeCredit = succeed
     End Function
@@ -394,7 +394,7 @@ Partial Class GMACSki
 
         If GCommit Then Call EndTransactionGGSDC(succeed)
 
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EUpdateTimeCredit, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "UpdateTimeCredit", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EUpdateTimeCredit, GBasic.GDeclaration.EErrorLevel.ElError, "GMACSki", "UpdateTimeCredit", "", "", 0, "")
         UpdateTimeCredit = succeed
     End Function
 
@@ -436,7 +436,7 @@ Partial Class GMACSki
 
         ' The error is recorded before the result set is closed. The return value still carries
         ' the outcome to the caller.
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EFindTimeCredit, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "FindTimeCredit", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EFindTimeCredit, GBasic.GDeclaration.EErrorLevel.ElError, "GMACSki", "FindTimeCredit", "", "", 0, "")
 
         If Not LResult Is Nothing Then LResult.Close()
 
@@ -479,7 +479,7 @@ Partial Class GMACSki
 
         If GCommit Then Call EndTransactionGGSDC(succeed)
 
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EAddNewNoConsTimeCredit, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "AddNewNoConsTimeCredit", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EAddNewNoConsTimeCredit, GBasic.GDeclaration.EErrorLevel.ElError, "GMACSki", "AddNewNoConsTimeCredit", "", "", 0, "")
 
         AddNewNoConsTimeCredit = succeed
     End Function
@@ -515,7 +515,7 @@ Partial Class GMACSki
 
         If GCommit Then Call EndTransactionGGSDC(succeed)
 
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EUpdateNoConsTimeCredit, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "UpdateNoConsTimeCredit", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EUpdateNoConsTimeCredit, GBasic.GDeclaration.EErrorLevel.ElError, "GMACSki", "UpdateNoConsTimeCredit", "", "", 0, "")
         UpdateNoConsTimeCredit = succeed
     End Function
 
@@ -559,7 +559,7 @@ Partial Class GMACSki
         End If
 
         ' A failed query and an empty result both record the same find-fail code.
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EFindNoConsTimeCredit, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "FindNoConsTimeCredit", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EFindNoConsTimeCredit, GBasic.GDeclaration.EErrorLevel.ElError, "GMACSki", "FindNoConsTimeCredit", "", "", 0, "")
 
         If Not LResult Is Nothing Then LResult.Close()
 
@@ -597,7 +597,7 @@ Partial Class GMACSki
 
         If GCommit Then Call EndTransactionGGSDC(succeed)
 
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EAddNewPointCredit, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "AddNewPointCredit", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EAddNewPointCredit, GBasic.GDeclaration.EErrorLevel.ElError, "GMACSki", "AddNewPointCredit", "", "", 0, "")
 
         AddNewPointCredit = succeed
     End Function
@@ -632,7 +632,7 @@ Partial Class GMACSki
         If GCommit Then Call EndTransactionGGSDC(succeed)
 
         ' The error is recorded after the transaction has ended, whichever step failed.
-        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EUpdatePointCredit, GBasic.GDeclaration.EErrorLevel.ELError, "GMACSki", "UpdatePointCredit", "", "", 0, "")
+        If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EUpdatePointCredit, GBasic.GDeclaration.EErrorLevel.ElError, "GMACSki", "UpdatePointCredit", "", "", 0, "")
         UpdatePointCredit = succeed
     End Function
 

@@ -187,7 +187,7 @@ Partial Class GMACSki
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
                      70,
-                     GBasic.GDeclaration.EErrorLevel.ELError,
+                     GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "AddNewFreeTimeCredit", "", "", 0, "")
         End If
@@ -228,7 +228,7 @@ Partial Class GMACSki
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
                      71,
-                     GBasic.GDeclaration.EErrorLevel.ELError,
+                     GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "UpdateFreeTimeCredit", "", "", 0, "")
         End If
@@ -273,7 +273,7 @@ Partial Class GMACSki
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
                      72,
-                     GBasic.GDeclaration.EErrorLevel.ELError,
+                     GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "FindFreeTimeCredit", "", "", 0, "")
         End If
@@ -353,7 +353,7 @@ Partial Class GMACSki
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
                      73,
-                     GBasic.GDeclaration.EErrorLevel.ELError,
+                     GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "AddNewTicketCodeFreetime", "", "", 0, "")
         End If
@@ -388,7 +388,7 @@ Partial Class GMACSki
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
                      74,
-                     GBasic.GDeclaration.EErrorLevel.ELError,
+                     GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "UpdateTicketCodeFreetime", "", "", 0, "")
         End If
@@ -422,7 +422,7 @@ Partial Class GMACSki
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
                     75,
-                    GBasic.GDeclaration.EErrorLevel.ELError,
+                    GBasic.GDeclaration.EErrorLevel.ElError,
                     "GMACSki",
                     "DeleteTicketCodeFreetime", "", "", 0, "")
         End If
@@ -463,7 +463,7 @@ Partial Class GMACSki
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
                      76,
-                     GBasic.GDeclaration.EErrorLevel.ELError,
+                     GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "FindTicketCodeFreetime", "", "", 0, "")
         End If
@@ -508,7 +508,7 @@ Partial Class GMACSki
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
                      77,
-                     GBasic.GDeclaration.EErrorLevel.ELError,
+                     GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "AddNewTicketCodeTemposki", "", "", 0, "")
         End If
@@ -544,7 +544,7 @@ Partial Class GMACSki
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
                      78,
-                     GBasic.GDeclaration.EErrorLevel.ELError,
+                     GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "UpdateTicketCodeTemposki", "", "", 0, "")
         End If
@@ -578,7 +578,7 @@ Partial Class GMACSki
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
                     79,
-                    GBasic.GDeclaration.EErrorLevel.ELError,
+                    GBasic.GDeclaration.EErrorLevel.ElError,
                     "GMACSki",
                     "DeleteTicketCodeTemposki", "", "", 0, "")
         End If
@@ -628,7 +628,7 @@ Partial Class GMACSki
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
                      80,
-                     GBasic.GDeclaration.EErrorLevel.ELError,
+                     GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "FindTicketCodeTemposki", "", "", 0, "")
         End If
@@ -688,7 +688,7 @@ Partial Class GMACSki
 		If Not Result Then
 			GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
 					 81,
-					 GBasic.GDeclaration.EErrorLevel.ELError,
+					 GBasic.GDeclaration.EErrorLevel.ElError,
 					 "GMACSki",
 					 "AddNewTicketCodeStandard", "", "", 0, "")
 		End If
@@ -733,7 +733,7 @@ Partial Class GMACSki
 		If Not Result Then
 			GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
 					 82,
-					 GBasic.GDeclaration.EErrorLevel.ELError,
+					 GBasic.GDeclaration.EErrorLevel.ElError,
 					 "GMACSki",
 					 "UpdateTicketCodeStandard", "", "", 0, "")
 		End If
@@ -767,7 +767,7 @@ Partial Class GMACSki
 		If Not Result Then
 			GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
 					83,
-					GBasic.GDeclaration.EErrorLevel.ELError,
+					GBasic.GDeclaration.EErrorLevel.ElError,
 					"GMACSki",
                     "DeleteTicketCodeStandard", "", "", 0, "")
 		End If

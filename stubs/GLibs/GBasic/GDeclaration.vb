@@ -4,21 +4,13 @@ Namespace GBasic
     Public Module GDeclaration
 
         ''' <summary>
-        ''' Error levels. The library names them in several spellings; each spelling is one of four
-        ''' levels: information, warning, error and fatal.
+        ''' Error levels: information, warning, error and fatal.
         ''' </summary>
         Public Enum EErrorLevel
-            EEL0 = 0
-            WARNING = 1
-            ErrorL_Warning = 1
+            ElInformation = 0
+            ElWarning = 1
             ElError = 2
-            [ERROR] = 2
-            Error_Bad = 2
-            ERR_ERROR = 2
-            ESError = 2
-            EEStop = 2
             ElFatal = 3
-            ERRORLEVEL_FATAL = 3
         End Enum
 
         ''' <summary>

@@ -354,7 +354,7 @@ Namespace GHandShake
 
         Friend Shared Function NewError(ByVal Text As String, ByVal Info As String, ByVal System As String) As GError
             Dim gerror As New GError
-            gerror.InitWithString(Text, GDeclaration.EErrorLevel.Error_Bad, "GHS2Request", "Send", Info, System)
+            gerror.InitWithString(Text, GDeclaration.EErrorLevel.ElError, "GHS2Request", "Send", Info, System)
             Return gerror
         End Function
 

@@ -137,11 +137,11 @@ Public Class GACSkiBarCode
         Dim mResult As Boolean
         mResult = True
         If GPrinterType = 0 Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 10, 0, 1, "GACSkiBarCode", "Mandatory", "", "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, GDeclaration.EGSDDomain.EGSDACSkiBarCode, Error_Renamed.EMandatoryPrinterType, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiBarCode", "Mandatory", "", "", 0, "")
             mResult = False
         End If
         If mResult And GPaperSource = 0 Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 10, 1, 1, "GACSkiBarCode", "Mandatory", "", "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, GDeclaration.EGSDDomain.EGSDACSkiBarCode, Error_Renamed.EMandatoryPaperSource, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiBarCode", "Mandatory", "", "", 0, "")
             mResult = False
         End If
         Mandatory = mResult

@@ -113,11 +113,11 @@ Public Class GACSkiBlockKeycard
         Dim mResult As Boolean
         mResult = True
         If SDInternalRef = 0 Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 16, 0, 1, "GACSkiBlockKeycard", "Mandatory", "", "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, GDeclaration.EGSDDomain.EGSDACSkiBlockKeycard, Error_Renamed.EMandatorySDInternalRef, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiBlockKeycard", "Mandatory", "", "", 0, "")
             mResult = False
         End If
         If mResult And SDCurrentCode = 0 Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 16, 1, 1, "GACSkiBlockKeycard", "Mandatory", "", "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, GDeclaration.EGSDDomain.EGSDACSkiBlockKeycard, Error_Renamed.EMandatorySDCurrentCode, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiBlockKeycard", "Mandatory", "", "", 0, "")
             mResult = False
         End If
         Mandatory = mResult

@@ -62,7 +62,7 @@ Public Class GACSkiCompany
         Dim mResult As Boolean
         mResult = True
         If mResult And GCompanyCode.Value = "" Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 0, 1, 1, "GACSkiCompany", "Mandatory", "", "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, GDeclaration.EGSDDomain.EGSDACSkiCompany, Error_Renamed.EMandatoryGCompanyCode, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiCompany", "Mandatory", "", "", 0, "")
             mResult = False
         End If
         Mandatory = mResult

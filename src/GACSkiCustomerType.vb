@@ -125,13 +125,13 @@ Public Class GACSkiCustomerType
     Private Function Mandatory() As Boolean
         Dim mResult As Boolean
         If SDInternalRef = 0 Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 2, 0, 1, "GACSkiCustomerType", "Mandatory", "", "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, GDeclaration.EGSDDomain.EGSDACSkiCustomerType, Error_Renamed.EMandatorySDInternalRef, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiCustomerType", "Mandatory", "", "", 0, "")
             mResult = False
         Else If (SDDomainCode = 0) Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 2, 1, 1, "GACSkiCustomerType", "Mandatory", "", "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, GDeclaration.EGSDDomain.EGSDACSkiCustomerType, Error_Renamed.EMandatorySDDomainCode, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiCustomerType", "Mandatory", "", "", 0, "")
             mResult = False
         Else If SDRightCode > 255 Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 2, 2, 1, "GACSkiCustomerType", "Mandatory", SDRightCode.ToString(), "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, GDeclaration.EGSDDomain.EGSDACSkiCustomerType, Error_Renamed.EOverflowCustomerType, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiCustomerType", "Mandatory", SDRightCode.ToString(), "", 0, "")
             mResult = False
         Else
             mResult = True

@@ -92,11 +92,11 @@ Public Class GACSkiCustomerTypeLink
         Dim mResult As Boolean
         mResult = True
         If InternalRef = 0 Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 4, 0, 1, "GACSkiCustomerTypeLink", "Mandatory", "", "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, GDeclaration.EGSDDomain.EGSDACSkiCustomerTypeLink, Error_Renamed.EMandatoryInternalRef, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiCustomerTypeLink", "Mandatory", "", "", 0, "")
             mResult = False
         End If
         If mResult And ACSkiCustomerType_SDInternalRef = 0 Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 4, 2, 1, "GACSkiCustomerTypeLink", "Mandatory", "", "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, GDeclaration.EGSDDomain.EGSDACSkiCustomerTypeLink, Error_Renamed.EMandatoryACSkiCustomerType_SDInternalRef, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiCustomerTypeLink", "Mandatory", "", "", 0, "")
             mResult = False
         End If
         Mandatory = mResult

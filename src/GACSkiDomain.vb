@@ -217,7 +217,7 @@ Public Class GACSkiDomain
             End If
         Next
 
-        GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 1, 1, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiDomain", System.Reflection.MethodBase.GetCurrentMethod().Name, domain.ToString, "", 0, "")
+        GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, EError.EFindDomain, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiDomain", System.Reflection.MethodBase.GetCurrentMethod().Name, domain.ToString, "", 0, "")
         Return Nothing
     End Function
 
@@ -243,7 +243,7 @@ Public Class GACSkiDomain
             End If
         Next
 
-        GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 1, 1, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiDomain", System.Reflection.MethodBase.GetCurrentMethod().Name, companyId.ToString, "", 0, "")
+        GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, EError.EFindDomain, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiDomain", System.Reflection.MethodBase.GetCurrentMethod().Name, companyId.ToString, "", 0, "")
         Return Nothing
     End Function
 
@@ -368,7 +368,7 @@ Public Class GACSkiDomain
                         ' 2->3->1 and finds 1. Any cycle aborts the whole update.
                         If CheckDomainsLink(domlinks, link.SDDomainCodeChild, link.SDDomainCodeParent, 0) Then
                             ' si une référence circulaire apparait, terminer avec erreur
-                            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 1, 2, GBasic.GDeclaration.EErrorLevel.ElError, "GACSkiDomain", "ActuDomain", _
+                            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, EError.ECircularReference, GBasic.GDeclaration.EErrorLevel.ElError, "GACSkiDomain", "ActuDomain", _
                                 link.SDDomainCodeChild.ToString & "-> " & link.SDDomainCodeParent.ToString, "", 0, "")
                             GGlobal.GSDControlI.EndTransaction(False)
                             Return False

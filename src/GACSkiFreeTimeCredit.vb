@@ -151,7 +151,7 @@ Public Class GACSkiFreetimeCredit
         'check mandatory -> ACSkiValidity_SDInternalRef
         bMandatory = ACSkiValidity_SDInternalRef = 0
         If bMandatory Then
-            Call GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 17, Error_Renamed.EMandatoryACSkiValidity_SDInternalRef, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiFreeTimeCredit", "Mandatory", "", "", 0, "")
+            Call GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, GDeclaration.EGSDDomain.EGSDACSkiFreeTimeCredit, Error_Renamed.EMandatoryACSkiValidity_SDInternalRef, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiFreeTimeCredit", "Mandatory", "", "", 0, "")
             bReturn = False
         End If
 

@@ -122,7 +122,7 @@ Public Class GACSkiHourCredit
         'check mandatory -> ACSkiValidity_SDInternalRef
         bMandatory = ACSkiValidity_SDInternalRef = 0
         If bMandatory Then
-            Call GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 12, Error_Renamed.EMandatoryACSkiValidity_SDInternalRef, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiHourCredit", "Mandatory", "", "", 0, "")
+            Call GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, GDeclaration.EGSDDomain.EGSDACSkiHourCredit, Error_Renamed.EMandatoryACSkiValidity_SDInternalRef, GBasic.GDeclaration.EErrorLevel.ElWarning, "GACSkiHourCredit", "Mandatory", "", "", 0, "")
             bReturn = False
         End If
 

@@ -73,13 +73,13 @@ Public Class GACSkiValidityLink
     Private Function Mandatory() As Boolean
         Dim ReturnValue As Boolean = True
         If InternalRef = 0 Then
-            GSDControlI.Error.Init(MMessage, 5, Error_Renamed.EMandatoryInternalRef, GBasic.GDeclaration.EErrorLevel.ElError,
+            GSDControlI.Error.Init(MMessage, GDeclaration.EGSDDomain.EGSDACSkiValidityLink, Error_Renamed.EMandatoryInternalRef, GBasic.GDeclaration.EErrorLevel.ElError,
                                    "GACSkiValidityLink", "Mandatory")
             ReturnValue = False
         End If
         ' Checked only when InternalRef passed, so at most one error is reported per call.
         If ReturnValue And ACSkiValidity_SDInternalRef = 0 Then
-            GSDControlI.Error.Init(MMessage, 5, Error_Renamed.EMandatoryACSkiValidity_SDInternalRef,
+            GSDControlI.Error.Init(MMessage, GDeclaration.EGSDDomain.EGSDACSkiValidityLink, Error_Renamed.EMandatoryACSkiValidity_SDInternalRef,
                                    GBasic.GDeclaration.EErrorLevel.ElError, "GACSkiValidityLink", "Mandatory")
             ReturnValue = False
         End If

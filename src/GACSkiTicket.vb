@@ -179,8 +179,7 @@ Public Class GACSkiTicket
         Return True
     End Function
     ''' <summary>
-    ''' Only SDInternalRef is required, so the customer type and validity refs may stay 0. Error
-    ''' domain 9 is passed here as a literal, not through a constant.
+    ''' Only SDInternalRef is required, so the customer type and validity refs may stay 0.
     ''' </summary>
     Private Function Mandatory() As Boolean
 
@@ -188,7 +187,7 @@ Public Class GACSkiTicket
         GoodToGo = True
 
         If SDInternalRef = 0 Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 9, Error_Renamed.EMandatorySDInternalRef, GBasic.GDeclaration.EErrorLevel.ElError, "GACSkiTicket", "Mandatory", "", "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, GDeclaration.EGSDDomain.EGSDACSkiTicket, Error_Renamed.EMandatorySDInternalRef, GBasic.GDeclaration.EErrorLevel.ElError, "GACSkiTicket", "Mandatory", "", "", 0, "")
             GoodToGo = False
         End If
 

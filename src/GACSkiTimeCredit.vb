@@ -135,7 +135,7 @@ Public Class GACSkiTimeCredit
                 '--------------------------------------------------------------------------------
                 '               Controle sur SkiValidityID : OBLIGATOIRE
                 '--------------------------------------------------------------------------------
-                GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 6, Error_Renamed.EMandatoryACSkiValidity_SDInternalRef, GBasic.GDeclaration.EErrorLevel.ElError, "GACSkiTimeCredit", "Mandatory", "", "", 0, "")
+                GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, GDeclaration.EGSDDomain.EGSDACSkiTimeCredit, Error_Renamed.EMandatoryACSkiValidity_SDInternalRef, GBasic.GDeclaration.EErrorLevel.ElError, "GACSkiTimeCredit", "Mandatory", "", "", 0, "")
                 GoodToGo = False
             End If
         End If

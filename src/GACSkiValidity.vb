@@ -259,19 +259,19 @@ Public Class GACSkiValidity
             '--------------------------------------------------------------------------------
             '               Controle sur SDInternalRef : OBLIGATOIRE
             '--------------------------------------------------------------------------------
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 3, Error_Renamed.EMandatorySDInternalRef, GBasic.GDeclaration.EErrorLevel.ElError, "GACSkiValidity", "Mandatory", "", "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, GDeclaration.EGSDDomain.EGSDACSkiValidity, Error_Renamed.EMandatorySDInternalRef, GBasic.GDeclaration.EErrorLevel.ElError, "GACSkiValidity", "Mandatory", "", "", 0, "")
             Mandatory = False
         ElseIf SDDomainCode = 0 Then
             '--------------------------------------------------------------------------------
             '               Controle sur SDDomainCode : OBLIGATOIRE
             '--------------------------------------------------------------------------------
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 3, Error_Renamed.EMandatorySDDomainCode, GBasic.GDeclaration.EErrorLevel.ElError, "GACSkiValidity", "Mandatory", "", "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, GDeclaration.EGSDDomain.EGSDACSkiValidity, Error_Renamed.EMandatorySDDomainCode, GBasic.GDeclaration.EErrorLevel.ElError, "GACSkiValidity", "Mandatory", "", "", 0, "")
             Mandatory = False
         ElseIf (SDLeftCode > 255) Then
             '--------------------------------------------------------------------------------
             '               Controle sur SDLeftCode : OBLIGATOIRE
             '--------------------------------------------------------------------------------
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, 3, Error_Renamed.EOverflowValidity, GBasic.GDeclaration.EErrorLevel.ElError, "GACSkiValidity", "Mandatory", SDLeftCode.ToString(), "", 0, "")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, GDeclaration.EGSDDomain.EGSDACSkiValidity, Error_Renamed.EOverflowValidity, GBasic.GDeclaration.EErrorLevel.ElError, "GACSkiValidity", "Mandatory", SDLeftCode.ToString(), "", 0, "")
             Mandatory = False
         Else
             Mandatory = True

@@ -45,7 +45,7 @@ Partial Friend Class GMACSki
             End If
         End If
         If Not FindPointCredit Then
-            GSDControlI.Error.Init(MMessage, MyDomain, 32, EErrorLevel.ElError, "GMACSki", "FindPointCredit", "", "", 0, "")
+            GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EFindPointCredit, EErrorLevel.ElError, "GMACSki", "FindPointCredit", "", "", 0, "")
         End If
         ' The result set is closed whether or not a row was found. The Nothing check covers a
         ' query that returned no result set.
@@ -79,7 +79,7 @@ Partial Friend Class GMACSki
         ' Also reached when the transaction could not be opened, so error 56 covers both a
         ' failed begin and a failed insert.
         If Not AddNewHourCredit Then
-            GSDControlI.Error.Init(MMessage, MyDomain, 56, EErrorLevel.ElError, "GMACSki", "AddNewHourCredit", "", "", 0, "")
+            GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EAddNewHourCredit, EErrorLevel.ElError, "GMACSki", "AddNewHourCredit", "", "", 0, "")
         End If
     End Function
 
@@ -104,7 +104,7 @@ Partial Friend Class GMACSki
         If GCommit Then EndTransactionGGSDC(UpdateHourCredit)
 
         If Not UpdateHourCredit Then
-            GSDControlI.Error.Init(MMessage, MyDomain, 57, EErrorLevel.ElError, "GMACSki", "UpdateHourCredit", "", "", 0, "")
+            GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EUpdateHourCredit, EErrorLevel.ElError, "GMACSki", "UpdateHourCredit", "", "", 0, "")
         End If
     End Function
 
@@ -137,7 +137,7 @@ Partial Friend Class GMACSki
             End If
         End If
         If Not FindHourCredit Then
-            GSDControlI.Error.Init(MMessage, MyDomain, 58, EErrorLevel.ElError, "GMACSki", "FindHourCredit", "", "", 0, "")
+            GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EFindHourCredit, EErrorLevel.ElError, "GMACSki", "FindHourCredit", "", "", 0, "")
         End If
         If Not rdoResultset Is Nothing Then rdoResultset.Close()
     End Function
@@ -184,7 +184,7 @@ Partial Friend Class GMACSki
         If GCommit Then EndTransactionGGSDC(AddNewSectionCredit)
 
         If Not AddNewSectionCredit Then
-            GSDControlI.Error.Init(MMessage, MyDomain, 59, EErrorLevel.ElError, "GMACSki", "AddNewSectionCredit", "", "", 0, "")
+            GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EAddNewSectionCredit, EErrorLevel.ElError, "GMACSki", "AddNewSectionCredit", "", "", 0, "")
         End If
     End Function
 
@@ -222,7 +222,7 @@ Partial Friend Class GMACSki
         If GCommit Then EndTransactionGGSDC(UpdateSectionCredit)
 
         If Not UpdateSectionCredit Then
-            GSDControlI.Error.Init(MMessage, MyDomain, 60, EErrorLevel.ElError, "GMACSki", "UpdateSectionCredit", "", "", 0, "")
+            GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EUpdateSectionCredit, EErrorLevel.ElError, "GMACSki", "UpdateSectionCredit", "", "", 0, "")
         End If
     End Function
 
@@ -278,7 +278,7 @@ Partial Friend Class GMACSki
             End If
         End If
         If Not FindSectionCredit Then
-            GSDControlI.Error.Init(MMessage, MyDomain, 61, EErrorLevel.ElError, "GMACSki", "FindSectionCredit", "", "", 0, "")
+            GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EFindSectionCredit, EErrorLevel.ElError, "GMACSki", "FindSectionCredit", "", "", 0, "")
         End If
         If Not rdoResultset Is Nothing Then rdoResultset.Close()
     End Function
@@ -336,7 +336,7 @@ Partial Friend Class GMACSki
         If GCommit Then EndTransactionGGSDC(AddNewMultiCredit)
 
         If Not AddNewMultiCredit Then
-            GSDControlI.Error.Init(MMessage, MyDomain, 62, EErrorLevel.ElError, "GMACSki", "AddNewMultiCredit", "", "", 0, "")
+            GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EAddNewMultiCredit, EErrorLevel.ElError, "GMACSki", "AddNewMultiCredit", "", "", 0, "")
         End If
     End Function
 

@@ -67,7 +67,7 @@ Partial Friend Class GMACSki
         If MOK = False Then
             ' Each method reports under MyDomain with its own message number, so the numbers must
             ' stay distinct per method.
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, 63, EErrorLevel.ElError, "GMACSki", "UpdateMultiCredit")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EUpdateMultiCredit, EErrorLevel.ElError, "GMACSki", "UpdateMultiCredit")
         End If
 
         UpdateMultiCredit = MOK
@@ -142,7 +142,7 @@ Partial Friend Class GMACSki
         End If
 
         If MOK = False Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, 64, EErrorLevel.ElError, "GMACSki", "FindMultiCredit")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EFindMultiCredit, EErrorLevel.ElError, "GMACSki", "FindMultiCredit")
 
         End If
 
@@ -188,7 +188,7 @@ Partial Friend Class GMACSki
         End If
 
         If FindFirstCustomerType = False Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, 35, EErrorLevel.ElError, "GMACSki", "FindFirstCustomerType")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EFindFirstCustomerType, EErrorLevel.ElError, "GMACSki", "FindFirstCustomerType")
         End If
 
     End Function
@@ -278,7 +278,7 @@ Partial Friend Class GMACSki
         End If
 
         If FindFirstValidity = False Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, 36, EErrorLevel.ElError, "GMACSki", "FindFirstValidity")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EFindFirstValidity, EErrorLevel.ElError, "GMACSki", "FindFirstValidity")
         End If
 
     End Function
@@ -351,7 +351,7 @@ Partial Friend Class GMACSki
         End If
 
         If FindFirstCustomerTypeLink = False Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, 37, EErrorLevel.ElError, "GMACSki", "FindFirstCustomerTypeLink")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EFindFirstCustomerTypeLink, EErrorLevel.ElError, "GMACSki", "FindFirstCustomerTypeLink")
         End If
     End Function
     '----------------------------------------------------------------------------------------------------
@@ -447,7 +447,7 @@ Partial Friend Class GMACSki
         End If
 
         If FindFirstValidityLink = False Then
-            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, 38, EErrorLevel.ElError, "GMACSki", "FindFirstValidityLink")
+            GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EFindFirstValidityLink, EErrorLevel.ElError, "GMACSki", "FindFirstValidityLink")
         End If
     End Function
     '----------------------------------------------------------------------------------------------------

@@ -186,7 +186,7 @@ Partial Class GMACSki
         ' outcome of the commit.
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
-                     70,
+                     Error_Renamed.EAddNewFreeTimeCredit,
                      GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "AddNewFreeTimeCredit", "", "", 0, "")
@@ -227,7 +227,7 @@ Partial Class GMACSki
 
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
-                     71,
+                     Error_Renamed.EUpdateFreeTimeCredit,
                      GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "UpdateFreeTimeCredit", "", "", 0, "")
@@ -272,7 +272,7 @@ Partial Class GMACSki
 
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
-                     72,
+                     Error_Renamed.EFindFreeTimeCredit,
                      GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "FindFreeTimeCredit", "", "", 0, "")
@@ -352,7 +352,7 @@ Partial Class GMACSki
 
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
-                     73,
+                     Error_Renamed.EAddNewTicketCodeFreetime,
                      GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "AddNewTicketCodeFreetime", "", "", 0, "")
@@ -387,7 +387,7 @@ Partial Class GMACSki
 
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
-                     74,
+                     Error_Renamed.EUpdateTicketCodeFreetime,
                      GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "UpdateTicketCodeFreetime", "", "", 0, "")
@@ -421,7 +421,7 @@ Partial Class GMACSki
         End If
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
-                    75,
+                    Error_Renamed.EDeleteTicketCodeFreetime,
                     GBasic.GDeclaration.EErrorLevel.ElError,
                     "GMACSki",
                     "DeleteTicketCodeFreetime", "", "", 0, "")
@@ -462,7 +462,7 @@ Partial Class GMACSki
 
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
-                     76,
+                     Error_Renamed.EFindTicketCodeFreetime,
                      GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "FindTicketCodeFreetime", "", "", 0, "")
@@ -507,7 +507,7 @@ Partial Class GMACSki
 
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
-                     77,
+                     Error_Renamed.EAddNewTicketCodeTemposki,
                      GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "AddNewTicketCodeTemposki", "", "", 0, "")
@@ -543,7 +543,7 @@ Partial Class GMACSki
 
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
-                     78,
+                     Error_Renamed.EUpdateTicketCodeTemposki,
                      GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "UpdateTicketCodeTemposki", "", "", 0, "")
@@ -577,7 +577,7 @@ Partial Class GMACSki
         End If
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
-                    79,
+                    Error_Renamed.EDeleteTicketCodeTemposki,
                     GBasic.GDeclaration.EErrorLevel.ElError,
                     "GMACSki",
                     "DeleteTicketCodeTemposki", "", "", 0, "")
@@ -627,7 +627,7 @@ Partial Class GMACSki
 
         If Not Result Then
             GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
-                     80,
+                     Error_Renamed.EFindTicketCodeTemposki,
                      GBasic.GDeclaration.EErrorLevel.ElError,
                      "GMACSki",
                      "FindTicketCodeTemposki", "", "", 0, "")
@@ -687,7 +687,7 @@ Partial Class GMACSki
 
 		If Not Result Then
 			GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
-					 81,
+					 Error_Renamed.EAddNewTicketCodeStandard,
 					 GBasic.GDeclaration.EErrorLevel.ElError,
 					 "GMACSki",
 					 "AddNewTicketCodeStandard", "", "", 0, "")
@@ -732,7 +732,7 @@ Partial Class GMACSki
 
 		If Not Result Then
 			GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
-					 82,
+					 Error_Renamed.EUpdateTicketCodeStandard,
 					 GBasic.GDeclaration.EErrorLevel.ElError,
 					 "GMACSki",
 					 "UpdateTicketCodeStandard", "", "", 0, "")
@@ -766,7 +766,7 @@ Partial Class GMACSki
 		End If
 		If Not Result Then
 			GGlobal.GSDControlI.Error.Init(MMessage, MyDomain,
-					83,
+					Error_Renamed.EDeleteTicketCodeStandard,
 					GBasic.GDeclaration.EErrorLevel.ElError,
 					"GMACSki",
                     "DeleteTicketCodeStandard", "", "", 0, "")

@@ -32,7 +32,7 @@ Partial Friend Class GMACSki
 		End If
 
 		If Not Ody Then
-			Call GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, 42, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "FindTicket")
+			Call GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EFindTicket, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "FindTicket")
 		End If
 
 		' The result set is closed on every path, found or not.
@@ -71,7 +71,7 @@ Partial Friend Class GMACSki
 		End If
 
 		If Not Ody Then
-			GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, 65, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "FindLabelTicket")
+			GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EFindLabelTicket, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "FindLabelTicket")
 		End If
 
 		If Not (MyResult Is Nothing) Then MyResult.Close()
@@ -105,7 +105,7 @@ Partial Friend Class GMACSki
 		End If
 
 		If Not Ody Then
-			GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, 43, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "FindFirstTicket")
+			GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EFindFirstTicket, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "FindFirstTicket")
 		End If
 		Return Ody
 	End Function
@@ -202,7 +202,7 @@ Partial Friend Class GMACSki
 
 		' any error ?
 		If Not AddOK Then
-			Call GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, 44, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "AddNewBarCode")
+			Call GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EAddNewBarCode, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "AddNewBarCode")
 		End If
 
 		AddNewBarCode = AddOK
@@ -249,7 +249,7 @@ Partial Friend Class GMACSki
 
 		' any error ?
 		If Not UpdOK Then
-			Call GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, 45, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "UpdateBarCode")
+			Call GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EUpdateBarCode, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "UpdateBarCode")
 		End If
 
 		UpdateBarCode = UpdOK
@@ -285,7 +285,7 @@ Partial Friend Class GMACSki
 
 		' any error ?
 		If Not DelOK Then
-			Call GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, 46, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "DeleteBarCode")
+			Call GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EDeleteBarCode, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "DeleteBarCode")
 		End If
 
 		DeleteBarCode = DelOK
@@ -320,7 +320,7 @@ Partial Friend Class GMACSki
 		End If
 
 		If Not Ody Then
-			GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, 47, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "FindFirstBarCode")
+			GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EFindFirstBarCode, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "FindFirstBarCode")
 		End If
 		FindFirstBarCode = Ody
 	End Function
@@ -653,7 +653,7 @@ Partial Friend Class GMACSki
 		End If
 
 		If Not DelOK Then
-			Call GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, 50, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "DeleteAllBarCode")
+			Call GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EDeleteAllBarCode, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "DeleteAllBarCode")
 		End If
 
 		DeleteAllBarCode = DelOK

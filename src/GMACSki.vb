@@ -50,7 +50,7 @@ Partial Friend Class GMACSki
     If GCommit = True Then GGlobal.EndTransactionGGSDC(Result)
 
     If Result = False Then GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, _
-                          MyDomain, 0, GBasic.GDeclaration.EErrorLevel.ElInformation, _
+                          MyDomain, Error_Renamed.EAddNewCompany, GBasic.GDeclaration.EErrorLevel.ElInformation, _
                           "GMACSki", "AddNewCompany", "", "", 0, "")
     Return (Result)
   End Function
@@ -107,7 +107,7 @@ Partial Friend Class GMACSki
     If GCommit = True Then GGlobal.EndTransactionGGSDC(Result)
 
     If Result = False Then GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, _
-                          MyDomain, 1, GBasic.GDeclaration.EErrorLevel.ElInformation, _
+                          MyDomain, Error_Renamed.EDeleteCompany, GBasic.GDeclaration.EErrorLevel.ElInformation, _
                           "GMACSki", "DeleteCompany", "", "", 0, "")
 
     Return (Result)
@@ -240,7 +240,7 @@ Partial Friend Class GMACSki
     If GCommit = True Then GGlobal.EndTransactionGGSDC(Result)
 
     If Result = False Then GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, _
-                          MyDomain, 67, GBasic.GDeclaration.EErrorLevel.ElInformation, _
+                          MyDomain, Error_Renamed.EDeleteAllSection, GBasic.GDeclaration.EErrorLevel.ElInformation, _
                           "GMACSki", "DeleteAllSection", "", "", 0, "")
 
     Return (Result)
@@ -268,7 +268,7 @@ Partial Friend Class GMACSki
     If GCommit = True Then GGlobal.EndTransactionGGSDC(Result)
 
     If Result = False Then GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, _
-                          MyDomain, 68, GBasic.GDeclaration.EErrorLevel.ElInformation, _
+                          MyDomain, Error_Renamed.EAddNewSection, GBasic.GDeclaration.EErrorLevel.ElInformation, _
                           "GMACSki", "AddNewSection", "", "", 0, "")
 
     Return (Result)
@@ -289,7 +289,7 @@ Partial Friend Class GMACSki
       ACSkiSection.SDLabel.Value = TmpResult.rdoColumns("SDLabel").Value
     Else
       GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, _
-                     MyDomain, 66, GBasic.GDeclaration.EErrorLevel.ElInformation, _
+                     MyDomain, Error_Renamed.EFindSection, GBasic.GDeclaration.EErrorLevel.ElInformation, _
                      "GMACSki", "FindSection", "", "", 0, "")
     End If
 
@@ -394,7 +394,7 @@ Partial Friend Class GMACSki
     End If
 
     If Result = False Then GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, _
-                          MyDomain, 8, GBasic.GDeclaration.EErrorLevel.ElInformation, _
+                          MyDomain, Error_Renamed.EFindCustomerType, GBasic.GDeclaration.EErrorLevel.ElInformation, _
                           "GMACSki", "FindCustomerType", "", "", 0, "")
 
     If Not TmpResult Is Nothing Then
@@ -537,7 +537,7 @@ Partial Friend Class GMACSki
     ' The error is raised after the transaction has been ended, so it reports an already finished
     ' attempt.
     If Result = False Then GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, _
-                          MyDomain, 10, GBasic.GDeclaration.EErrorLevel.ElInformation, _
+                          MyDomain, Error_Renamed.EUpdateValidity, GBasic.GDeclaration.EErrorLevel.ElInformation, _
                           "GMACSki", "UpdateValidity", "", "", 0, "")
 
     Return (Result)
@@ -633,7 +633,7 @@ Partial Friend Class GMACSki
     End If
 
     If Result = False Then GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, _
-                          MyDomain, 12, GBasic.GDeclaration.EErrorLevel.ElInformation, _
+                          MyDomain, Error_Renamed.EFindValidity, GBasic.GDeclaration.EErrorLevel.ElInformation, _
                           "GMACSki", "FindValidity", "", "", 0, "")
 
     If Not TmpResult Is Nothing Then

@@ -2,7 +2,6 @@ Option Strict Off
 Option Explicit On
 
 Imports GSDControl.GDeclaration
-Imports GSDControl.GACSkiDeclaration
 Imports GBasic.GSQLUtility
 Imports GBasic.GDeclaration
 

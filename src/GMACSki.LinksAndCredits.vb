@@ -1,4 +1,3 @@
-Imports GSDControl.GFDeclaration
 Imports GSDControl.GDeclaration
 
 Partial Class GMACSki

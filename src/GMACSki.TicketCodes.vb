@@ -2,8 +2,6 @@ Option Strict Off
 Option Explicit On
 
 Imports GSDControl.GGlobal
-Imports GSDControl.GSDCDeclaration
-Imports UpgradeSupport.GBasicGBGlobal_definst
 Imports GSDControl.GDeclaration
 Imports GBasic.GDeclarationCS
 Imports GBasic.GConstBasicCS

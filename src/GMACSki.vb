@@ -1,7 +1,6 @@
 #Region "Imports"
 Imports System.Data.SqlClient
 Imports GSDControl.GDeclaration
-Imports GSDControl.GACSki.GDeclaration
 #End Region
 
 Partial Friend Class GMACSki

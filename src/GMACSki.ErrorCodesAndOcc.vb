@@ -275,16 +275,16 @@ Partial Friend Class GMACSki
 			ACSkiTicketCodeStandard.SDInternalRef = SDInternalRef
 			' Null columns fall back to fixed defaults: no code type here, keep original end
 			' validity, and credit taken from the validity.
-			If Not IsDBNull(rsTemp.get_rdoColumns("CodeType").Value) Then ACSkiTicketCodeStandard.CodeType = rsTemp.get_rdoColumns("CodeType").Value Else ACSkiTicketCodeStandard.CodeType = GACSkiTicketCodeStandard.EStandardCodeType.ESCTNone
-			ACSkiTicketCodeStandard.NoExpandable.SQLToVB(rsTemp.get_rdoColumns("NoExpandable"), GGlobal.MDB.BaseType)
-			ACSkiTicketCodeStandard.CheckCustomerCategory.SQLToVB(rsTemp.get_rdoColumns("CheckCustomerCategory"), GGlobal.MDB.BaseType)
-			ACSkiTicketCodeStandard.CheckValidity.SQLToVB(rsTemp.get_rdoColumns("CheckValidity"), GGlobal.MDB.BaseType)
-			ACSkiTicketCodeStandard.CheckNotValidTicket.SQLToVB(rsTemp.get_rdoColumns("CheckNotValidTicket"), GGlobal.MDB.BaseType)
-			ACSkiTicketCodeStandard.KeepOriginalTicketCode.SQLToVB(rsTemp.get_rdoColumns("KeepOriginalTicketCode"), GGlobal.MDB.BaseType)
-			If Not IsDBNull(rsTemp.get_rdoColumns("EndValidity").Value) Then ACSkiTicketCodeStandard.EndValidity = rsTemp.get_rdoColumns("EndValidity").Value Else ACSkiTicketCodeStandard.EndValidity = GACSkiTicketCodeStandard.EStandardEndValidity.ESEVKeepOriginal
-			If Not IsDBNull(rsTemp.get_rdoColumns("CreditType").Value) Then ACSkiTicketCodeStandard.CreditType = rsTemp.get_rdoColumns("CreditType").Value Else ACSkiTicketCodeStandard.CreditType = GACSkiTicketCodeStandard.EStandardCreditType.ESCTUseValidity
-			ACSkiTicketCodeStandard.CreditRatio.SQLToVB(rsTemp.get_rdoColumns("CreditRatio"))
-			ACSkiTicketCodeStandard.DeleteIfEmpty.SQLToVB(rsTemp.get_rdoColumns("DeleteIfEmpty"), GGlobal.MDB.BaseType)
+			If Not IsDBNull(rsTemp.rdoColumns("CodeType").Value) Then ACSkiTicketCodeStandard.CodeType = rsTemp.rdoColumns("CodeType").Value Else ACSkiTicketCodeStandard.CodeType = GACSkiTicketCodeStandard.EStandardCodeType.ESCTNone
+			ACSkiTicketCodeStandard.NoExpandable.SQLToVB(rsTemp.rdoColumns("NoExpandable"), GGlobal.MDB.BaseType)
+			ACSkiTicketCodeStandard.CheckCustomerCategory.SQLToVB(rsTemp.rdoColumns("CheckCustomerCategory"), GGlobal.MDB.BaseType)
+			ACSkiTicketCodeStandard.CheckValidity.SQLToVB(rsTemp.rdoColumns("CheckValidity"), GGlobal.MDB.BaseType)
+			ACSkiTicketCodeStandard.CheckNotValidTicket.SQLToVB(rsTemp.rdoColumns("CheckNotValidTicket"), GGlobal.MDB.BaseType)
+			ACSkiTicketCodeStandard.KeepOriginalTicketCode.SQLToVB(rsTemp.rdoColumns("KeepOriginalTicketCode"), GGlobal.MDB.BaseType)
+			If Not IsDBNull(rsTemp.rdoColumns("EndValidity").Value) Then ACSkiTicketCodeStandard.EndValidity = rsTemp.rdoColumns("EndValidity").Value Else ACSkiTicketCodeStandard.EndValidity = GACSkiTicketCodeStandard.EStandardEndValidity.ESEVKeepOriginal
+			If Not IsDBNull(rsTemp.rdoColumns("CreditType").Value) Then ACSkiTicketCodeStandard.CreditType = rsTemp.rdoColumns("CreditType").Value Else ACSkiTicketCodeStandard.CreditType = GACSkiTicketCodeStandard.EStandardCreditType.ESCTUseValidity
+			ACSkiTicketCodeStandard.CreditRatio.SQLToVB(rsTemp.rdoColumns("CreditRatio"))
+			ACSkiTicketCodeStandard.DeleteIfEmpty.SQLToVB(rsTemp.rdoColumns("DeleteIfEmpty"), GGlobal.MDB.BaseType)
 		End If
 		
 		If Not FindTicketCodeStandard Then
@@ -458,8 +458,8 @@ Partial Friend Class GMACSki
 		If FindChipTypeByCompany Then
 			While Not rdoTemp.EOF
                 Dim oChipType As GChipType = New GChipType
-                oChipType.ChipTypeLabel = rdoTemp.get_rdoColumns("ChipName").Value
-                oChipType.ChipTypeCode = rdoTemp.get_rdoColumns("ChipId").Value
+                oChipType.ChipTypeLabel = rdoTemp.rdoColumns("ChipName").Value
+                oChipType.ChipTypeCode = rdoTemp.rdoColumns("ChipId").Value
                 ' Chip types are appended; the list is not cleared first.
                 ListChipType.Add(oChipType, Nothing, Nothing, Nothing)
 				rdoTemp.MoveNext()

@@ -236,10 +236,6 @@ Namespace GBasic
             Current = 0
         End Sub
 
-        Public Function get_rdoColumns(ByVal Name As String) As GMDBColumn
-            Return rdoColumns(Name)
-        End Function
-
         Friend Function ColumnIndex(ByVal Name As String) As Integer
             Dim index As Integer
             If Not Names.TryGetValue(Name, index) Then Throw New ArgumentException("Unknown column " & Name)

@@ -267,7 +267,6 @@ Public Class GGSDControl
 		iPriceGroupCode As GBasic.GBString, iMoreInfoCode As GBasic.GBString, iMoreInfoValue As GBasic.GBString, ByRef answer As GFindControlDataSki370Answer) As Boolean
 
 		Dim Request As New GRequest
-		Dim ACSkiCustomerType As New GACSkiCustomerType
 		Dim bSuccess As Boolean
 
 		bSuccess = iCompanyCode IsNot Nothing
@@ -344,7 +343,7 @@ Public Class GGSDControl
 
 		FindG7LinkAnswer = FindG7Link(ACSkiCustomerType.SDInternalRef, ACSkiValidity.SDInternalRef)
 		If FindG7LinkAnswer.Success = True Then
-			oTicketCode = DirectCast(FindG7LinkAnswer.Tickets, List(Of GTicketCodeUsage))(0).Code + DirectCast(FindG7LinkAnswer.Tickets, List(Of GTicketCodeUsage))(0).Usage.ToString
+			oTicketCode = FindG7LinkAnswer.Tickets(0).Code + FindG7LinkAnswer.Tickets(0).Usage.ToString
 			oTicketLabel = oTicketCode + " (" + ACSkiCustomerType.SDLabel.Value + " " + ACSkiValidity.SDLabel.Value + ")"
 		Else
 			oTicketCode = ACSkiCustomerType.SDCode.Value + "-" + ACSkiValidity.SDCode.Value
@@ -373,7 +372,7 @@ Public Class GGSDControl
 
 	Public Function IsLawControlReloadable(MaskNumber As Integer) As Boolean
 		Select Case MaskNumber
-			Case 14, 25, 51, 52, 54
+			Case ELawControl.ELCHourCredit, ELawControl.ELCFreeTimeCredit, ELawControl.ELCNoConsTimeCredit, ELawControl.ELCPointCredit, ELawControl.ELCMultiCredit
 				Return True
 			Case Else
 				Return False
@@ -453,10 +452,10 @@ Public Class GGSDControl
 		Dim DsnEntry As New GBasic.GDsn
 		Dim bSuccess As Boolean
 		Dim DSNName As String = ""
-		Dim CreateOk As Boolean
+		Dim bFound As Boolean
 		Dim Company As New GData.GCompany
 		Dim GConfig As New GBasic.GConfig
-		Dim RecursedTime As Boolean
+		Dim bDTAControl As Boolean
 
 		If InitOk Then Return True
 
@@ -473,10 +472,10 @@ Public Class GGSDControl
 			GConfig.Init(GBasicGBGlobal_definst.GB.ConcatDirectoryFile(GBasicGBGlobal_definst.GB.GPath, "ini\GSDControl.ini"))
 			bSDControl = False
 			bHS2Control = False
-			CreateOk = GDataGDGlobal_definst.GD.FindFirstCompany(Company)
+			bFound = GDataGDGlobal_definst.GD.FindFirstCompany(Company)
 			' Each flag becomes True when any company allows its feature, not only the current
 			' company.
-			Do While CreateOk
+			Do While bFound
 				If bSDControl = False Then
 					If Company.Allow("SCDCompany") Then
 						bSDControl = True
@@ -489,12 +488,12 @@ Public Class GGSDControl
 					End If
 				End If
 
-				If RecursedTime = False Then
+				If bDTAControl = False Then
 					If Company.Allow("SDTAControl") Then
-						RecursedTime = True
+						bDTAControl = True
 					End If
 				End If
-				CreateOk = GDataGDGlobal_definst.GD.FindNextCompany(Company)
+				bFound = GDataGDGlobal_definst.GD.FindNextCompany(Company)
 			Loop
 		End If
 
@@ -550,7 +549,7 @@ Public Class GGSDControl
 		If bSuccess Then
 			' Only one access control is created. DTA takes priority over HSH2, which takes
 			' priority over Ski370. When no flag is set, none is created and Init still succeeds.
-			If RecursedTime Then
+			If bDTAControl Then
 				bSuccess = GAccessControl.CreateAccessControl(GAccessControl.AccessControlTypeEnum.DTA)
 			Else
 				If bHS2Control Then
@@ -639,7 +638,7 @@ Public Class GGSDControl
 			Return True
 		End If
 
-		If FindSBC(CType(GDevice.GDeclaration.EPrinterType.EPTAny, GDevice.GDeclaration.EPrinterType), GDevice.GDeclaration.EPaperSource.EPSAny, Field) Then
+		If FindSBC(GDevice.GDeclaration.EPrinterType.EPTAny, GDevice.GDeclaration.EPaperSource.EPSAny, Field) Then
 			Return True
 		Else
 			Return False
@@ -684,8 +683,8 @@ Public Class GGSDControl
 		' TicketCode and Usage change only on success.
 		FindG7LinkAnswer = FindG7Link(i_SDRefRight, i_SDRefLeft)
 		If FindG7LinkAnswer.Success Then
-			TicketCode.Value = DirectCast(FindG7LinkAnswer.Tickets, List(Of GTicketCodeUsage))(0).Code
-			Usage = DirectCast(FindG7LinkAnswer.Tickets, List(Of GTicketCodeUsage))(0).Usage
+			TicketCode.Value = FindG7LinkAnswer.Tickets(0).Code
+			Usage = FindG7LinkAnswer.Tickets(0).Usage
 		End If
 
 		Return FindG7LinkAnswer.Success
@@ -852,8 +851,8 @@ Public Class GGSDControl
 			If Not FindG7LinkAnswer.Success Then
 				Return False
 			Else
-				Usage = DirectCast(FindG7LinkAnswer.Tickets, List(Of GTicketCodeUsage))(0).Usage
-				Return GDataGDGlobal_definst.GD.FindTicketWithoutKey(CompanyCode, New GBString(DirectCast(FindG7LinkAnswer.Tickets, List(Of GTicketCodeUsage))(0).Code), Usage, Ticket)
+				Usage = FindG7LinkAnswer.Tickets(0).Usage
+				Return GDataGDGlobal_definst.GD.FindTicketWithoutKey(CompanyCode, New GBString(FindG7LinkAnswer.Tickets(0).Code), Usage, Ticket)
 			End If
 		End If
 	End Function
@@ -969,12 +968,12 @@ Public Class GGSDControl
 	''' non-empty. Values are appended as given, so callers pass text that is already valid in a
 	''' query string.
 	''' </summary>
-	Public Function MakeReqWebRideHistory(ChidSerialNumber As String, Optional ControlNum As String = "*", Optional CashdeskNum As String = "",
+	Public Function MakeReqWebRideHistory(ChipSerialNumber As String, Optional ControlNum As String = "*", Optional CashdeskNum As String = "",
 	  Optional StartDate As String = "", Optional EndDate As String = "") As String
 
 		Dim answer As String
 
-		answer = "http://" & WebServerName & "/OnlineFX/kartenverfolgung.asp?DS=" & ChidSerialNumber
+		answer = "http://" & WebServerName & "/" & DirReport & "/kartenverfolgung.asp?DS=" & ChipSerialNumber
 		answer = answer & "&lsnr=" & ControlNum
 		If CashdeskNum <> "" Then answer = answer & "&kanr=" & CashdeskNum
 		If StartDate <> "" Then answer = answer & "&startdate=" & StartDate
@@ -1003,16 +1002,16 @@ Public Class GGSDControl
 	Public Function MakePSNR(upid As String, ctnum As String) As String
 		If String.IsNullOrEmpty(ctnum) Then Return String.Empty
 		Dim ctParts() As String = ctnum.Split("-"c)
-		Dim midfix As Integer = 0
-		If ctParts.Length <> 2 OrElse Not Integer.TryParse(ctParts(0), midfix) Then Return String.Empty
+		Dim prefix As Integer = 0
+		If ctParts.Length <> 2 OrElse Not Integer.TryParse(ctParts(0), prefix) Then Return String.Empty
 		Dim parts() As String = upid.Split("_"c)
 		If parts.Length <> 3 Then Return String.Empty
-		Dim prefix As Integer = 0
-		If Not Integer.TryParse(parts(1), prefix) Then Return String.Empty
+		Dim midfix As Integer = 0
+		If Not Integer.TryParse(parts(1), midfix) Then Return String.Empty
 		If UseOcc And parts(0) = CStr(CommonConfig.RegionId) Then
-			Return parts(0) & "-" & prefix.ToString & "-" & parts(2)
+			Return parts(0) & "-" & midfix.ToString & "-" & parts(2)
 		Else
-			Return midfix.ToString & "-" & parts(0) & "-" & prefix.ToString & "-" & parts(2)
+			Return prefix.ToString & "-" & parts(0) & "-" & midfix.ToString & "-" & parts(2)
 		End If
 	End Function
 

@@ -303,7 +303,6 @@ Public Class GGSDHS2
         Dim utid As String = GHandShake.GGlobal.MakeUTID(DatacarrierId.ChipType, DatacarrierId.SerialNumber)
         Dim coding As GHandShake.GGlobal.EACHS2Coding = GHandShake.GGlobal.MakeCoding(DatacarrierId.ChipType)
         Dim request = New GHS2Request(CompanyCode)
-        Dim HS2permissionList As New List(Of GHandShake.GPermission)
 
         ' First inquiry to get ALL permission attached to the lead
         request.AddInquiryPermissions(coding, utid, GHandShake.GGlobal.EACHS2InquiryOption.Specific_permission Or GHandShake.GGlobal.EACHS2InquiryOption.Specific_blocked_status Or GHandShake.GGlobal.EACHS2InquiryOption.Specific_group_id, GHandShake.GGlobal.EACHS2InquiryPermissionStatus.All_permissions_characteristic)
@@ -426,7 +425,7 @@ Public Class GGSDHS2
     ''' <returns>List of permission present on the datacarrier and suitable with status-filter</returns>
     Private Function GetPermissionList(ByVal CompanyCode As String, ByVal Coding As GHandShake.GGlobal.EACHS2Coding, ByVal UTID As String, ByVal status As GHandShake.GGlobal.EACHS2InquiryPermissionStatus) As GHandShake.GPermission()
         Dim HS2Request = New GHS2Request(CompanyCode)
-        Dim listTickets As List(Of GHandShake.GPermission) = New List(Of GHandShake.GPermission)
+        Dim listPermissions As List(Of GHandShake.GPermission) = New List(Of GHandShake.GPermission)
 
         HS2Request.AddInquiryPermissions(Coding, UTID, GHandShake.GGlobal.EACHS2InquiryOption.Specific_permission Or GHandShake.GGlobal.EACHS2InquiryOption.Specific_group_id, status)
 
@@ -453,14 +452,14 @@ Public Class GGSDHS2
         Dim permission As GHandShake.GPermission = Nothing
         Dim bresult As Boolean = Me.GetFirstPermission(permission)
         While bresult
-            listTickets.Add(permission)
+            listPermissions.Add(permission)
 
             bresult = Me.GetNextPermission(permission)
         End While
 
         ' An empty array means the inquiry succeeded but the card carries no permission matching
         ' the status filter.
-        Return listTickets.ToArray
+        Return listPermissions.ToArray
     End Function
 
     ''' <summary>
@@ -691,17 +690,14 @@ Public Class GGSDHS2
     End Function
 
     Public Function CancelHandshake2Control(ByVal CompanyCode As String, ByVal serialNumberFull As String, RTicket As GDevice.GRTicketCode) As GDevice.GDeclaration.ERequestStatus
-        Dim companyData As New GData.GCompany
         Dim hs2req As GHS2Request
         Dim blackRecord As New GHandShake.GBlackListRecord
         Dim whiteRecord As New GHandShake.GWhiteListRecord
-        Dim dtBegin As New GBDate
-        Dim dtEnd As New GBDate
         Dim listPermission As GHandShake.GPermission()
 
         ' NotImplemented means handshake control is off or not configured for this company, as
         ' opposed to Request_failed after a send.
-        If Not GGlobal.GSDControlI.bHs2Control Then
+        If Not GGlobal.GSDControlI.bHS2Control Then
             Return GDevice.GDeclaration.ERequestStatus.NotImplemented
         End If
 
@@ -815,8 +811,8 @@ Public Class GGSDHS2
         ' A TCP socket server can be probed directly with IsAlive. Any other transport falls back
         ' to a test request.
         If HS2Config.HS2TransmitType = GHandShake.GGlobal.EACHS2TransmitType.TCP_IP_socket Then
-            Dim DEmpty As GResponseView = GHandShake.GGlobal.IsAlive(HS2Config.HS2ServerName.Value, HS2Config.HS2ServerPort)
-            bIsHS2ServerAvailable = (DEmpty.Status = GResponseView.StatusEnum.SendRecv_ok)
+            Dim AliveResponse As GResponseView = GHandShake.GGlobal.IsAlive(HS2Config.HS2ServerName.Value, HS2Config.HS2ServerPort)
+            bIsHS2ServerAvailable = (AliveResponse.Status = GResponseView.StatusEnum.SendRecv_ok)
         Else
             'add connect to directory test-->can not check exact
             Dim Requesttest As New GHS2Request(CompanyCode)
@@ -882,21 +878,21 @@ Public Class GGSDHS2
         ' Node names are the element names the report stylesheet reads. Values are the localized
         ' labels from MMessage.
         Dim TransNode As New GBXMLNode
-        Dim TickeHistory As New GBXMLNode
+        Dim TicketHistory As New GBXMLNode
         Dim DateHis As New GBXMLNode
         Dim TimeHis As New GBXMLNode
         Dim Area As New GBXMLNode
         Dim Gate As New GBXMLNode
         Dim CheckPoint As New GBXMLNode
         Dim Entry As New GBXMLNode
-        Dim Exitt As New GBXMLNode
+        Dim ExitHis As New GBXMLNode
         Dim NotUsed As New GBXMLNode
 
         TransNode.Name = "Translation"
 
-        TickeHistory.Name = "TicketHistory"
-        TickeHistory.Value = MMessage.FindMessage(MyDomain, ELabel.ColTicket)
-        TransNode.AddChild(TickeHistory)
+        TicketHistory.Name = "TicketHistory"
+        TicketHistory.Value = MMessage.FindMessage(MyDomain, ELabel.ColTicket)
+        TransNode.AddChild(TicketHistory)
 
         DateHis.Name = "Date"
         DateHis.Value = MMessage.FindMessage(MyDomain, ELabel.ColDate)
@@ -922,9 +918,9 @@ Public Class GGSDHS2
         Entry.Value = MMessage.FindMessage(MyDomain, ELabel.ColEntry)
         TransNode.AddChild(Entry)
 
-        Exitt.Name = "Exit"
-        Exitt.Value = MMessage.FindMessage(MyDomain, ELabel.ColExit)
-        TransNode.AddChild(Exitt)
+        ExitHis.Name = "Exit"
+        ExitHis.Value = MMessage.FindMessage(MyDomain, ELabel.ColExit)
+        TransNode.AddChild(ExitHis)
 
         NotUsed.Name = "NotUsed"
         NotUsed.Value = MMessage.FindMessage(MyDomain, ELabel.ColNotUsed)
@@ -938,7 +934,6 @@ Public Class GGSDHS2
 
         Dim coding As GHandShake.GGlobal.EACHS2Coding = GHandShake.GGlobal.MakeCoding(chipId)
         Dim UTID As String = GHandShake.GGlobal.MakeUTID(chipId, serialNumber)
-        Dim permissionToBlock As New List(Of String)
         Dim ret As Boolean
         Dim listPermissionToCancel As GHandShake.GPermission()
 
@@ -968,17 +963,17 @@ Public Class GGSDHS2
         ' send.
         Dim req As New GHS2Request(CompanyCode)
         For Each perm In listPermissionToCancel
-            Dim bRecord = New GHandShake.GWhiteListRecord
-            bRecord.Action = GHandShake.GGlobal.EACHS2Action.Recalled
-            bRecord.SetCodingAndUTID(coding, UTID)
-            Dim perm_upid As GHandShake.GPermission = New GHandShake.GPermission()
-            perm_upid.UPId = perm.UPId
-            bRecord.Expire = New GBDate(New Date(2010, 1, 1))
-            bRecord.AddPermission(perm_upid)
-            req.AddWhitelistRecord(bRecord)
+            Dim HS2WhiteRecord = New GHandShake.GWhiteListRecord
+            HS2WhiteRecord.Action = GHandShake.GGlobal.EACHS2Action.Recalled
+            HS2WhiteRecord.SetCodingAndUTID(coding, UTID)
+            Dim HS2Perm As GHandShake.GPermission = New GHandShake.GPermission()
+            HS2Perm.UPId = perm.UPId
+            HS2WhiteRecord.Expire = New GBDate(New Date(2010, 1, 1))
+            HS2WhiteRecord.AddPermission(HS2Perm)
+            req.AddWhitelistRecord(HS2WhiteRecord)
         Next
 
-        Dim SendStatus As GHandShake.GResponseView.StatusEnum = req.Send(False).Status
+        req.Send(False)
 
         Return True
     End Function

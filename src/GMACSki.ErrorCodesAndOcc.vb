@@ -262,14 +262,14 @@ Partial Friend Class GMACSki
 	Public Function FindTicketCodeStandard(ByRef SDInternalRef As Integer, ByRef ACSkiTicketCodeStandard As GACSkiTicketCodeStandard) As Boolean
 		Dim SQLQuery As String
 		Dim rsTemp As GMDBResultSet
-		Dim StdError As Integer
+		Dim NbRows As Integer
 		
 		SQLQuery = "SELECT *"
 		SQLQuery = SQLQuery & " FROM ACSkiTicketCodeStandard"
 		SQLQuery = SQLQuery & " WHERE SDInternalRef=" & SDInternalRef
-		' Success needs both a working query and at least one row, since StdError here receives
-		' the row count; zero rows returns False and logs an error.
-		FindTicketCodeStandard = GGlobal.MDB.ExecuteQueryWithResult(SQLQuery, rsTemp, StdError) And StdError > 0
+		' Success needs both a working query and at least one row, since NbRows receives the
+		' row count; zero rows returns False and logs an error.
+		FindTicketCodeStandard = GGlobal.MDB.ExecuteQueryWithResult(SQLQuery, rsTemp, NbRows) And NbRows > 0
 		
 		If FindTicketCodeStandard Then
 			ACSkiTicketCodeStandard.SDInternalRef = SDInternalRef
@@ -304,10 +304,10 @@ Partial Friend Class GMACSki
 	''' </summary>
 	Public Function AddNewDomainLinks(ByRef ACSkiDomainLinks As GACSkiDomainLinks, ByRef GCommit As Boolean) As Boolean
 		Dim SQLQuery As String
-		Dim StdError As Boolean
+		Dim Result As Boolean
 		
 		' Starts True so the query still runs when no transaction is begun here.
-		StdError = True
+		Result = True
 		
         SQLQuery = "INSERT INTO ACSkiDomainLinks (SDDomainCodeParent,SDDomainCodeChild)"
         ' Domain codes go in as unquoted integers, so they must convert with CInt.
@@ -316,24 +316,24 @@ Partial Friend Class GMACSki
 		SQLQuery = SQLQuery & ")"
 		
 		If GCommit Then
-			StdError = GGlobal.BeginTransactionGGSDC
+			Result = GGlobal.BeginTransactionGGSDC
 		End If
 		
-		If StdError Then
-			StdError = GGlobal.MDB.ExecuteQuery(SQLQuery)
+		If Result Then
+			Result = GGlobal.MDB.ExecuteQuery(SQLQuery)
 		End If
 		
 		If GCommit Then
 			' The query outcome is handed over so the transaction ends according to whether the
 			' insert worked.
-			GGlobal.EndTransactionGGSDC(StdError)
+			GGlobal.EndTransactionGGSDC(Result)
 		End If
 		
-		If Not StdError Then
+		If Not Result Then
 			GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, GMACSki.Error_Renamed.EAddNewDomainLinks, GBasic.GDeclaration.EErrorLevel.ElError, "GMACSki", "AddNewDomainLinks", "", "", 0, "")
 		End If
 		
-		AddNewDomainLinks = StdError
+		AddNewDomainLinks = Result
 		
 	End Function
 	
@@ -343,35 +343,35 @@ Partial Friend Class GMACSki
 	''' follows GCommit as in AddNewDomainLinks.
 	''' </summary>
 	Public Function DeleteAllSupportedChipType(ByVal GCommit As Boolean) As Boolean
-		Dim StdError As Boolean
+		Dim Result As Boolean
 		Dim SQLQuery As String
 		
 		SQLQuery = "DELETE FROM ACSkiSupportedChipType"
 		
-		StdError = True
+		Result = True
 		
 		If GCommit Then
-			StdError = GGlobal.BeginTransactionGGSDC
+			Result = GGlobal.BeginTransactionGGSDC
 		End If
 		
-		If StdError Then
-			StdError = GGlobal.MDB.ExecuteQuery(SQLQuery)
+		If Result Then
+			Result = GGlobal.MDB.ExecuteQuery(SQLQuery)
 		End If
 		
 		If GCommit Then
-			GGlobal.EndTransactionGGSDC(StdError)
+			GGlobal.EndTransactionGGSDC(Result)
 		End If
 		
-		DeleteAllSupportedChipType = StdError
+		DeleteAllSupportedChipType = Result
 	End Function
 	
 
 	Public Function AddNewPeriodGroup(ByVal ACSkiPeriodGroup As GACSkiPeriodGroup, ByVal GCommit As Boolean) As Boolean
 		
 		Dim SQLQuery As String
-		Dim StdError As Boolean
+		Dim Result As Boolean
 		
-		StdError = True
+		Result = True
 		
 	    SQLQuery = "INSERT INTO ACSkiPeriodGroup (SDInternalRef, SDDomainCode,SDLabel)"
 		' SDInternalRef is written as given, so the caller supplies a key not already used.
@@ -383,18 +383,18 @@ Partial Friend Class GMACSki
 		SQLQuery = SQLQuery & ")"
 		
 		If GCommit Then
-			StdError = GGlobal.BeginTransactionGGSDC
+			Result = GGlobal.BeginTransactionGGSDC
 		End If
 		
-		If StdError Then
-			StdError = GGlobal.MDB.ExecuteQuery(SQLQuery)
+		If Result Then
+			Result = GGlobal.MDB.ExecuteQuery(SQLQuery)
 		End If
 		
 		If GCommit Then
-			GGlobal.EndTransactionGGSDC(StdError)
+			GGlobal.EndTransactionGGSDC(Result)
 		End If
 		
-		AddNewPeriodGroup = StdError
+		AddNewPeriodGroup = Result
 		
 	End Function
 	
@@ -404,36 +404,33 @@ Partial Friend Class GMACSki
 	Public Function DeleteAllPeriodGroup(ByVal GCommit As Boolean) As Boolean
 		
 		Dim SQLQuery As String
-		Dim StdError As Boolean
+		Dim Result As Boolean
 		
 		SQLQuery = "DELETE FROM ACSkiPeriodGroup"
 		
-		StdError = True
+		Result = True
 		
 		If GCommit Then
-			StdError = GGlobal.BeginTransactionGGSDC
+			Result = GGlobal.BeginTransactionGGSDC
 		End If
 		
-		If StdError Then
-			StdError = GGlobal.MDB.ExecuteQuery(SQLQuery)
+		If Result Then
+			Result = GGlobal.MDB.ExecuteQuery(SQLQuery)
 		End If
 		
 		If GCommit Then
-			GGlobal.EndTransactionGGSDC(StdError)
+			GGlobal.EndTransactionGGSDC(Result)
 		End If
 		
-		DeleteAllPeriodGroup = StdError
+		DeleteAllPeriodGroup = Result
 		
 	End Function
 	
 
 	Public Function FindChipTypeByCompany(ByVal CompanyCode As String, ByRef ListChipType As GCollectionGChipTypes) As Boolean
-        Dim StdError As Boolean
 		Dim SQLQuery As String
         Dim rdoTemp As GMDBResultSet = Nothing
         Dim NbRows As Integer
-
-        StdError = True
 
         ' DISTINCT because several customer-type links can lead to the same chip type.
         SQLQuery = "SELECT DISTINCT ACSkiSupportedChipType.ChipId, ACSkiSupportedChipType.ChipName"

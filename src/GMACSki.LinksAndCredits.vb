@@ -357,7 +357,7 @@ Partial Class GMACSki
         If GCommit Then Call EndTransactionGGSDC(succeed)
 
         ' The credit methods record an error on failure, including a failure to open the
-        ' transaction. The link methods only return False.
+        ' transaction. The link add, update and delete methods only return False.
         If Not succeed Then Call GSDControlI.Error.Init(MMessage, MyDomain, Error_Renamed.EAddNewTimeCredit, GBasic.GDeclaration.EErrorLevel.ElError, "GMACSki", "AddNewTimeCredit", "", "", 0, "")
 
         AddNewTimeCredit = succeed

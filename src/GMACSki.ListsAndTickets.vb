@@ -310,7 +310,7 @@ Partial Friend Class GMACSki
         ACSkiValidity.SDLeftCode = ValidityResult.rdoColumns("SDLeftCode").Value
         ACSkiValidity.SDLabel.SQLToVB(ValidityResult.rdoColumns("SDLabel").Value)
         ACSkiValidity.SDLawControl = ValidityResult.rdoColumns("SDLawControl").Value
-        ' 0 maps to ESDDNo, and any other value, for example 1 or -1, maps to ESDDYes.
+        ' 0 maps to ESDDNoPermit, and any other value, for example 1 or -1, maps to ESDDPermit.
         ACSkiValidity.SDDeposit = IIf(ValidityResult.rdoColumns("SDDeposit").Value = 0, ESDDeposit.ESDDNoPermit, ESDDeposit.ESDDPermit)
         ACSkiValidity.SDHourPeriod = ValidityResult.rdoColumns("SDHourPeriod").Value
 

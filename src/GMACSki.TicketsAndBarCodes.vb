@@ -16,11 +16,11 @@ Partial Friend Class GMACSki
 		Dim SQLQuery As String
 		Dim MyResult As GMDBResultSet = Nothing
 		Dim Nbr As Integer
-		Dim Ody As Boolean = True
+		Dim FindOK As Boolean = True
 
 		' request
 		SQLQuery = "SELECT * FROM ACSkiTicket" & " WHERE SDInternalRef=" & SDInternalRef
-		Ody = GGlobal.MDB.ExecuteQueryWithResult(SQLQuery, MyResult, Nbr)
+		FindOK = GGlobal.MDB.ExecuteQueryWithResult(SQLQuery, MyResult, Nbr)
 
 		' Under Option Strict Off a nonzero row count counts as True. Only the first row is read.
 		If Nbr Then
@@ -28,16 +28,16 @@ Partial Friend Class GMACSki
 			InitACSkiTicket(ACSkiTicket, MyResult)
 		Else
 			' A query that ran but found no row is reported the same way as a failed query.
-			Ody = False
+			FindOK = False
 		End If
 
-		If Not Ody Then
+		If Not FindOK Then
 			Call GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EFindTicket, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "FindTicket")
 		End If
 
 		' The result set is closed on every path, found or not.
 		If Not (MyResult Is Nothing) Then MyResult.Close()
-		FindTicket = Ody
+		FindTicket = FindOK
 	End Function
 
 	''' <summary>
@@ -49,7 +49,7 @@ Partial Friend Class GMACSki
 		Dim SQLQuery As String
 		Dim MyResult As GMDBResultSet = Nothing
 		Dim Nbr As Integer
-		Dim Ody As Boolean
+		Dim FindOK As Boolean
 
 		SQLQuery = "SELECT CT.SDLabel AS CTLabel,V.SDLabel AS VLabel"
 		SQLQuery = SQLQuery & " FROM ACSkiCustomerType AS CT, ACSkiValidity AS V, ACSkiTicket AS T"
@@ -61,7 +61,7 @@ Partial Friend Class GMACSki
 		SQLQuery = SQLQuery & " AND T.ACSkiValidity_SDInternalRef=V.SDInternalRef"
 		'UPGRADE_WARNING: Couldn't resolve default property of object MyResult(...).rdoColumns. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
 		' request
-		Ody = GGlobal.MDB.ExecuteQueryWithResult(SQLQuery, MyResult, Nbr)
+		FindOK = GGlobal.MDB.ExecuteQueryWithResult(SQLQuery, MyResult, Nbr)
 		'UPGRADE_WARNING: Couldn't resolve default property of object MyResult(...).rdoColumns. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
 		If Nbr Then
 			' Only the first row is read when several tickets link the same pair.
@@ -70,7 +70,7 @@ Partial Friend Class GMACSki
 			FindLabelTicket = ""
 		End If
 
-		If Not Ody Then
+		If Not FindOK Then
 			GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EFindLabelTicket, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "FindLabelTicket")
 		End If
 
@@ -85,29 +85,29 @@ Partial Friend Class GMACSki
 	Public Function FindFirstTicket(ByRef ACSkiTicket As GACSkiTicket) As Boolean
 		Dim Nbr As Integer
 		Dim SQLQuery As String
-		Dim Ody As Boolean
+		Dim FindOK As Boolean
 
 		SQLQuery = "SELECT * FROM ACSkiTicket ORDER BY SDInternalRef"
 
 		'-> request
-		Ody = GGlobal.MDB.ExecuteQueryWithResult(SQLQuery, TicketResult, Nbr)
+		FindOK = GGlobal.MDB.ExecuteQueryWithResult(SQLQuery, TicketResult, Nbr)
 
 		'UPGRADE_WARNING: Couldn't resolve default property of object TicketResult. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
 		If (Nbr = 0) And Not (TicketResult Is Nothing) Then
 			' Closed here so that no open cursor is left behind when the walk cannot start.
 			TicketResult.Close()
-			Ody = False
+			FindOK = False
 		End If
 
-		If Ody Then
+		If FindOK Then
 			' get first record
 			InitACSkiTicket(ACSkiTicket, TicketResult)
 		End If
 
-		If Not Ody Then
+		If Not FindOK Then
 			GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EFindFirstTicket, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "FindFirstTicket")
 		End If
-		Return Ody
+		Return FindOK
 	End Function
 
 	''' <summary>
@@ -116,21 +116,21 @@ Partial Friend Class GMACSki
 	''' is the normal end of the walk.
 	''' </summary>
 	Public Function FindNextTicket(ByRef ACSkiTicket As GACSkiTicket) As Boolean
-		Dim Ody As Boolean
+		Dim FindOK As Boolean
 
-		Ody = True
+		FindOK = True
 		TicketResult.MoveNext()
 		If TicketResult.EOF = True Then
-			Ody = False
+			FindOK = False
 			TicketResult.Close()
 		End If
 
-		If Ody Then
+		If FindOK Then
 			' get result
 			InitACSkiTicket(ACSkiTicket, TicketResult)
 		End If
 
-		FindNextTicket = Ody
+		FindNextTicket = FindOK
 
 	End Function
 
@@ -299,30 +299,30 @@ Partial Friend Class GMACSki
 	Public Function FindFirstBarCode(ByRef ACSkiBarCode As GACSkiBarCode) As Boolean
 		Dim SQLQuery As String
 		Dim Nbr As Integer
-		Dim Ody As Boolean
+		Dim FindOK As Boolean
 
-		Ody = True
+		FindOK = True
 		SQLQuery = "SELECT GPrinterType,GPaperSource,GXPos,GYPos,GXDim,GYDim,GWritingDirection,GStyle"
 		SQLQuery = SQLQuery & " FROM ACSkiBarCode"
 
 		'-> request
-		Ody = GGlobal.MDB.ExecuteQueryWithResult(SQLQuery, BarCodeResult, Nbr)
+		FindOK = GGlobal.MDB.ExecuteQueryWithResult(SQLQuery, BarCodeResult, Nbr)
 
 		'UPGRADE_WARNING: Couldn't resolve default property of object BarCodeResult. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
 		If (Nbr = 0) And Not (BarCodeResult Is Nothing) Then
 			BarCodeResult.Close()
-			Ody = False
+			FindOK = False
 		End If
 
-		If Ody Then
+		If FindOK Then
 			' get first record
 			InitBarCode(ACSkiBarCode)
 		End If
 
-		If Not Ody Then
+		If Not FindOK Then
 			GGlobal.GSDControlI.Error.Init(GGlobal.MMessage, MyDomain, Error_Renamed.EFindFirstBarCode, GBasic.GDeclaration.EErrorLevel.ElWarning, "GMACSki", "FindFirstBarCode")
 		End If
-		FindFirstBarCode = Ody
+		FindFirstBarCode = FindOK
 	End Function
 
 	''' <summary>
@@ -330,22 +330,22 @@ Partial Friend Class GMACSki
 	''' cursor is closed and False is returned without a warning.
 	''' </summary>
 	Public Function FindNextBarCode(ByRef ACSkiBarCode As GACSkiBarCode) As Boolean
-		Dim Ody As Boolean
+		Dim FindOK As Boolean
 
 
-		Ody = True
+		FindOK = True
 		BarCodeResult.MoveNext()
 		If BarCodeResult.EOF = True Then
-			Ody = False
+			FindOK = False
 			BarCodeResult.Close()
 		End If
 
-		If Ody Then
+		If FindOK Then
 			' get result
 			InitBarCode(ACSkiBarCode)
 		End If
 
-		FindNextBarCode = Ody
+		FindNextBarCode = FindOK
 
 	End Function
 

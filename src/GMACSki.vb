@@ -161,7 +161,7 @@ Partial Friend Class GMACSki
     Result = GGlobal.MDB.ExecuteQueryWithResult(SqlCmd, TmpResult, NbEnreg)
 
     If NbEnreg <> 0 Then
-      GCompanyCode = CStr(GBasic.GBString.ConvertFromSQL(TmpResult.rdoColumns("CompanyCode").Value))
+      GCompanyCode = GBasic.GBString.ConvertFromSQL(TmpResult.rdoColumns("CompanyCode").Value)
     Else
       Result = False
     End If
@@ -492,7 +492,7 @@ Partial Friend Class GMACSki
     SqlCmd &= "," & ACSkiValidity.SDLeftCode
     SqlCmd &= "," & ACSkiValidity.SDLabel.VBtoSQL()
     ' SDLawControl and SDDeposit are stored as their integer values. FindValidity maps SDDeposit
-    ' back, with 0 meaning DepNo.
+    ' back, with 0 meaning ESDDNoPermit.
     SqlCmd &= "," & CType(ACSkiValidity.SDLawControl, Integer)
     SqlCmd &= "," & CType(ACSkiValidity.SDDeposit, Integer)
     SqlCmd &= "," & CType(ACSkiValidity.SDHourPeriod, Integer) ' Une validité est rattachée à 0 période de réservation ou bien à 1
@@ -623,8 +623,8 @@ Partial Friend Class GMACSki
       ACSkiValidity.SDLeftCode = TmpResult.rdoColumns("SDLeftCode").Value
       ACSkiValidity.SDLabel.SQLToVB(TmpResult.rdoColumns("SDLabel"))
       ACSkiValidity.SDLawControl = TmpResult.rdoColumns("SDLawControl").Value
-      ' Any stored value other than 0 reads back as DepYes; for example, 2 becomes DepYes. Only 0
-      ' gives DepNo.
+      ' Any stored value other than 0 reads back as ESDDPermit; for example, 2 becomes ESDDPermit.
+      ' Only 0 gives ESDDNoPermit.
       ACSkiValidity.SDDeposit = IIf(TmpResult.rdoColumns("SDDeposit").Value = 0, ESDDeposit.ESDDNoPermit, ESDDeposit.ESDDPermit)
       ACSkiValidity.SDHourPeriod = TmpResult.rdoColumns("SDHourPeriod").Value
     Else

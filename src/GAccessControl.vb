@@ -292,12 +292,12 @@ Public MustInherit Class GAccessControl
         For Each t As GDevice.GRTicketCode In r.RTicketsCodes
             If Not String.IsNullOrEmpty(t.PermissionUPID) Then
                 ' The cancellation end date is the end of the configured day.
-                Dim RSI As ValidationView = CurrentAccessControl.CancelPermissionById(r.CompanyCode.Value, dci, t.PermissionUPID, UpgradeSupport.GDataGDGlobal_definst.GD.GDConfig.EndDate.EndOfDay())
-                If Not RSI.Value Then
+                Dim CancelResult As ValidationView = CurrentAccessControl.CancelPermissionById(r.CompanyCode.Value, dci, t.PermissionUPID, UpgradeSupport.GDataGDGlobal_definst.GD.GDConfig.EndDate.EndOfDay())
+                If Not CancelResult.Value Then
                     ' The rejection and its message are recorded on the request so the caller can
                     ' report them.
                     r.Status = GDevice.GDeclaration.ERequestStatus.Rejected
-                    r.StatusText = RSI.ErrorMessage
+                    r.StatusText = CancelResult.ErrorMessage
                     Return False
                 End If
             End If

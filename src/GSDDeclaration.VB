@@ -40,25 +40,25 @@ End Structure
 Public Structure CreateBarcodePermissionsView
     Private _status As CreateBarcodePermissionsStatusEnum
     Private _barcodePrintData As GDevice.GRField
-    Private _humanReadabIeInformation As String
+    Private _humanReadableInformation As String
 
-    Public Sub New(ByVal status As CreateBarcodePermissionsStatusEnum, ByVal barcodePrintData As GDevice.GRField, ByVal humanReadabIeInformation As String)
+    Public Sub New(ByVal status As CreateBarcodePermissionsStatusEnum, ByVal barcodePrintData As GDevice.GRField, ByVal humanReadableInformation As String)
         _status = status
         _barcodePrintData = barcodePrintData
-        _humanReadabIeInformation = humanReadabIeInformation
+        _humanReadableInformation = humanReadableInformation
     End Sub
 
     Public Sub New(ByVal status As CreateBarcodePermissionsStatusEnum, ByVal barcodePrintData As GDevice.GRField)
         _status = status
         _barcodePrintData = barcodePrintData
-        _humanReadabIeInformation = String.Empty
+        _humanReadableInformation = String.Empty
     End Sub
 
 
     Public Sub New(ByVal status As CreateBarcodePermissionsStatusEnum)
         _status = status
         _barcodePrintData = Nothing
-        _humanReadabIeInformation = String.Empty
+        _humanReadableInformation = String.Empty
     End Sub
 
     Public ReadOnly Property Status() As CreateBarcodePermissionsStatusEnum
@@ -75,7 +75,7 @@ Public Structure CreateBarcodePermissionsView
 
     Public ReadOnly Property HumanReadableInformation() As String
         Get
-            Return _humanReadabIeInformation
+            Return _humanReadableInformation
         End Get
     End Property
 End Structure

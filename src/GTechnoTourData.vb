@@ -12,8 +12,8 @@ Public Class GTechnoTourData
         Dim NbrAffected As Integer
         Dim i As Integer
         Dim Result As String
-        Dim SYear1st As Date
-        Dim SYear2st As Date
+        Dim StartSeasonNL300 As Date
+        Dim StartSeasonNL500 As Date
         Dim BarcodeData As String
         Dim Validity As Short
         Dim BCPrefix As Short
@@ -36,8 +36,8 @@ Public Class GTechnoTourData
             Found = MDB.ExecuteQueryWithResult(sSQL, RSTechnoTourData, NbrAffected)
             Found = Found And (NbrAffected = 1)
             If Found Then
-                SYear1st = RSTechnoTourData.rdoColumns("StartSeasonNL300").Value
-                SYear2st = RSTechnoTourData.rdoColumns("StartSeasonNL500").Value
+                StartSeasonNL300 = RSTechnoTourData.rdoColumns("StartSeasonNL300").Value
+                StartSeasonNL500 = RSTechnoTourData.rdoColumns("StartSeasonNL500").Value
                 ' Only the part of the ticket code before the first comma is used.
                 i = InStr(1, Request.TicketCode.Value, ",")
                 If i <= 0 Then
@@ -105,17 +105,17 @@ Public Class GTechnoTourData
 
                             ' Last Year of Validity
 
-                            BarcodeData = BarcodeData & Right("0" & Trim(CStr(DatePart(DateInterval.Year, DateAdd(DateInterval.Year, 1, SYear1st), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))), 1)
+                            BarcodeData = BarcodeData & Right("0" & Trim(CStr(DatePart(DateInterval.Year, DateAdd(DateInterval.Year, 1, StartSeasonNL300), FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1))), 1)
 
                             ' day in the year of start of the season
-                            BarcodeData = BarcodeData & Right("000" & Trim(CStr(DateDiff(DateInterval.Day, SYear1st, Request.StartValidityDate.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1)), 3)
+                            BarcodeData = BarcodeData & Right("000" & Trim(CStr(DateDiff(DateInterval.Day, StartSeasonNL300, Request.StartValidityDate.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1)), 3)
 
                             ' Now the checksum
                             BarcodeData = BarcodeData & Right("0" & CalcCheckDigit(BarcodeData, CType(1, Short)), 1)
                             ' 16 characters: company(2) desk(1) N(1) C(1) control(3) '@'
                             ' validity(2) last digit of the year after season start(1) day of
                             ' season(3, start day gives "001") check(1).
-                            BCNL300.Info = CStr(BarcodeData)
+                            BCNL300.Info = BarcodeData
                             BCNL300.Format = 8
                         End If
                         If (TechnoHHH > 0) Then
@@ -135,7 +135,7 @@ Public Class GTechnoTourData
                             End If
                             ' Method buy in advance
                             ' first day of season
-                            Result = DateDiff(DateInterval.Day, SYear2st, Request.StartValidityDate.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
+                            Result = DateDiff(DateInterval.Day, StartSeasonNL500, Request.StartValidityDate.Value, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1
                             BCPrefix = CType(Result, Short)
                             ' Company 315, desk 3, day 10 becomes company "15", desk "53" and
                             ' prefix "410".
@@ -150,14 +150,14 @@ Public Class GTechnoTourData
                             BarcodeData = Right("00" & Trim(CStr(TechnoCompanyCode)), 2)
                             BarcodeData = BarcodeData & Right("00" & Trim(CStr(TechnoCashDeskCode)), 2)
                             ' Only the last digit of the year after the season start is written.
-                            BarcodeData = BarcodeData & CStr((DatePart(DateInterval.Year, SYear2st, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1) Mod 10)
+                            BarcodeData = BarcodeData & CStr((DatePart(DateInterval.Year, StartSeasonNL500, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1) + 1) Mod 10)
                             BarcodeData = BarcodeData & Right("00000" & Trim(CStr(Request.GetControlNumber Mod 100000)), 5)
                             BarcodeData = BarcodeData & Right("0" & Trim(CStr(TechnoC)), 1)
                             BarcodeData = BarcodeData & Right("000" & Trim(CStr(TechnoHHH)), 3)
                             BarcodeData = BarcodeData & Right("000" & Trim(CStr(BCPrefix)), 3)
                             ' Now the checksum
                             BarcodeData = BarcodeData & CalcCheckDigit2of5Int(BarcodeData)
-                            BCNL500.Info = CStr(BarcodeData)
+                            BCNL500.Info = BarcodeData
                             BCNL500.Format = 10
                         End If
                     End If

@@ -5,7 +5,7 @@ Imports GSDControl
 ''' Makes a site (make-site.sh with site.sql and site.sd370.sql) in the folder given, or a temporary
 ''' one, starts the library on it as the cash desk does and runs a few jobs: it stores a customer type,
 ''' a validity, a ticket and their links, decodes the keycard codes of that ticket, finds its control
-''' data, checks a serial number and lists the cash desks of the SD370 central database.
+''' data, checks two serial numbers and lists the cash desks of the SD370 central database.
 ''' </summary>
 Module Example
 

@@ -398,11 +398,11 @@ Public Class GACSkiDomain
     End Function
 
     ''' <summary>
-    ''' Follows parent-to-child links depth first. Each nested level scans all links; iIndex counts
+    ''' Follows parent-to-child links depth first. Each nested level scans all links; iLevel counts
     ''' the levels, and a path longer than the link list repeats a link, so it stops there.
     ''' </summary>
-    Private Shared Function CheckDomainsLink(ByVal links As GACSkiDomainLinks(), ByVal SDDomainCodeParent As Short, ByVal SDDomainCodeChild As Short, iIndex As Integer) As Boolean
-        If iIndex > links.Length Then Return False
+    Private Shared Function CheckDomainsLink(ByVal links As GACSkiDomainLinks(), ByVal SDDomainCodeParent As Short, ByVal SDDomainCodeChild As Short, iLevel As Integer) As Boolean
+        If iLevel > links.Length Then Return False
         For i As Integer = 0 To links.Length - 1
             Dim link As GACSkiDomainLinks = links(i)
             If link.SDDomainCodeParent = SDDomainCodeParent Then
@@ -410,7 +410,7 @@ Public Class GACSkiDomain
                     Return True
                 Else
                     ' recursive check
-                    If CheckDomainsLink(links, link.SDDomainCodeChild, SDDomainCodeChild, iIndex + 1) Then
+                    If CheckDomainsLink(links, link.SDDomainCodeChild, SDDomainCodeChild, iLevel + 1) Then
                         Return True
                     End If
                 End If

@@ -93,7 +93,7 @@ Module HS2Server
         Return Record.<UPID>.Select(Function(u) FindPermission(Card, u.Value)).ToList()
     End Function
 
-    Private Function Day(ByVal Text As String) As Date
+    Private Function ParseDate(ByVal Text As String) As Date
         Return Date.Parse(Text, CultureInfo.InvariantCulture)
     End Function
 
@@ -117,9 +117,9 @@ Module HS2Server
                 Next
             Case "Transaction"
                 For Each t As XElement In card.<Transaction>
-                    Dim at As Date = Day(t.@Date)
-                    If Inquiry.<From>.Value <> "" AndAlso at.Date < Day(Inquiry.<From>.Value).Date Then Continue For
-                    If Inquiry.<To>.Value <> "" AndAlso at.Date > Day(Inquiry.<To>.Value).Date Then Continue For
+                    Dim at As Date = ParseDate(t.@Date)
+                    If Inquiry.<From>.Value <> "" AndAlso at.Date < ParseDate(Inquiry.<From>.Value).Date Then Continue For
+                    If Inquiry.<To>.Value <> "" AndAlso at.Date > ParseDate(Inquiry.<To>.Value).Date Then Continue For
                     answer.Add(<Transaction><Date><%= at.ToString("yyyy-MM-dd") %></Date><Time><%= at.ToString("HH:mm:ss") %></Time>
                                    <UPID><%= t.@UPID %></UPID><Area><%= t.@Area %></Area><Gate><%= t.@Gate %></Gate>
                                    <Checkpoint><%= t.@Checkpoint %></Checkpoint><Direction><%= t.@Direction %></Direction></Transaction>)

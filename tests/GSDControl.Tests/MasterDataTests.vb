@@ -1,8 +1,8 @@
 Imports Xunit
 
 ''' <summary>
-''' The library's own master data: companies, domains, pools, customer types, validities, credits,
-''' tickets and their code parameters, sections, period groups, barcode layouts and chip types.
+''' The library's own master data: companies, domains, pools, customer types and validities, and their
+''' deletion with their links.
 ''' </summary>
 Public Class MasterDataTests
     Inherits SiteTests

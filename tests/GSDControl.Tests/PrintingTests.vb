@@ -9,11 +9,11 @@ Imports Xunit
 Public Class PrintingTests
     Inherits SiteTests
     Public Sub New()
-        MyBase.New({"INSERT INTO Printer VALUES ('P1', 3)", "INSERT INTO CompanyOption VALUES ('SKI', 'SCDOcc')"},
+        MyBase.New({"INSERT INTO Printer VALUES ('P1', 3)", Data.CompanyOption("SCDOcc")},
                    "INSERT INTO ACSkiCompany (SDCompanyCode, GCompanyCode, WebServerName) VALUES (10, 'SKI', 'web.example')")
     End Sub
 
-    Private Shared Sub Layout(printerType As Integer, paperSource As Integer, x As Short)
+    Private Shared Sub AddLayout(printerType As Integer, paperSource As Integer, x As Short)
         Dim layout As New GSDControl.GACSkiBarCode With {.GPrinterType = CType(printerType, EPrinterType), .GPaperSource = paperSource, .GXPos = x}
         Assert.True(layout.AddNew(True))
     End Sub
@@ -23,13 +23,13 @@ Public Class PrintingTests
         Dim request As New GRequest With {.LocalPrinterCode = "P1", .PaperSource = CType(2, EPaperSource)}
         Dim field As New GRField
         Assert.False(GGSDControl.SDBCPosition(request, field))
-        Layout(EPrinterType.EPTAny, EPaperSource.EPSAny, 30)
+        AddLayout(EPrinterType.EPTAny, EPaperSource.EPSAny, 30)
         Assert.True(GGSDControl.SDBCPosition(request, field))
         Assert.Equal(30S, field.XPos)
-        Layout(3, EPaperSource.EPSAny, 20)
+        AddLayout(3, EPaperSource.EPSAny, 20)
         Assert.True(GGSDControl.SDBCPosition(request, field))
         Assert.Equal(20S, field.XPos)
-        Layout(3, 2, 10)
+        AddLayout(3, 2, 10)
         Assert.True(GGSDControl.SDBCPosition(request, field))
         Assert.Equal(10S, field.XPos)
         Assert.Equal(2S, field.YDim)
